@@ -1,0 +1,9 @@
+namespace VelmeNex.StrataFrame.UI.Icons
+{
+    /// <summary>
+    /// Contains no members.
+    /// </summary>
+    class IconFinder
+    {
+    }
+}
