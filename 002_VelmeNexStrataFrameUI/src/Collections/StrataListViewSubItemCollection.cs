@@ -116,9 +116,9 @@ namespace VelmeNex.StrataFrame.UI.Collections
             item.CheckSupport = checkSupportType;
             item.CheckedState = checkedState;
 
-            // NotSupported leaves the embedded control type at its default, so the check state is
+            // None leaves the embedded control type at its default, so the check state is
             // stored but no check box is shown.
-            if (checkSupportType != StrataCheckBoxSupportType.NotSupported)
+            if (checkSupportType != StrataCheckBoxSupportType.None)
                 item.EmbeddedControlType = StrataEmbeddedControlType.Checkbox;
 
             base.Add(item);
@@ -143,9 +143,9 @@ namespace VelmeNex.StrataFrame.UI.Collections
             item.RadioSupport = radioSupportType;
             item.RadioState = radioState;
 
-            // A radio button is shown only for a supported radio type; with NotSupported the state
+            // A radio button is shown only for a supported radio type; with None the state
             // is stored but not displayed.
-            if (radioSupportType != StrataRadioSupportType.NotSupported)
+            if (radioSupportType != StrataRadioSupportType.None)
                 item.EmbeddedControlType = StrataEmbeddedControlType.RadioButton;
 
             base.Add(item);
@@ -173,7 +173,7 @@ namespace VelmeNex.StrataFrame.UI.Collections
             item.Checked = @checked;
             item.SortValue = sortValue;
 
-            if (checkSupportType != StrataCheckBoxSupportType.NotSupported)
+            if (checkSupportType != StrataCheckBoxSupportType.None)
                 item.EmbeddedControlType = StrataEmbeddedControlType.Checkbox;
 
             base.Add(item);

@@ -818,9 +818,9 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                 // Check to see what type of button we're trying to render.
                 switch (buttonState)
                 {
-                    // Rollover and Down share a gradient that runs from dark to light. Every other
+                    // Hover and Down share a gradient that runs from dark to light. Every other
                     // state runs from light to dark.
-                    case StrataCollapsableButtonState.Rollover:
+                    case StrataCollapsableButtonState.Hover:
                     case StrataCollapsableButtonState.Down:
                         if (drawFlat)
                             _buttonBackground = new SolidBrush(backStartColor);

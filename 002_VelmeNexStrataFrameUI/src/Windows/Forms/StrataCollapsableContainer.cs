@@ -729,7 +729,7 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
         /// The theme is read again on every change, with the same fallback as the constructor, so
         /// _ap is never null while painting.
         /// </summary>
-        void ApplicationTheme_ApplicationThemeChanged(object sender, EventArgs e)
+        void ApplicationTheme_ApplicationThemeChanged(object sender, System.EventArgs e)
         {
             _ap = ApplicationTheme.ThemeProperties;
 
@@ -1560,7 +1560,7 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
 
             if (Collapsed != null)
             {
-                Collapsed(this, EventArgs.Empty);
+                Collapsed(this, System.EventArgs.Empty);
             }
         }
 
@@ -1618,7 +1618,7 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
             }
         }
 
-        protected override void OnMouseLeave(EventArgs e)
+        protected override void OnMouseLeave(System.EventArgs e)
         {
             base.OnMouseLeave(e);
 
@@ -1678,7 +1678,7 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
 
             if (Opened != null)
             {
-                Opened(this, EventArgs.Empty);
+                Opened(this, System.EventArgs.Empty);
             }
         }
 
@@ -1702,7 +1702,7 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
         {
         }
 
-        protected override void OnResize(EventArgs e)
+        protected override void OnResize(System.EventArgs e)
         {
             base.OnResize(e);
 

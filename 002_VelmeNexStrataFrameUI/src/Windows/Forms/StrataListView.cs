@@ -3340,14 +3340,14 @@ public class StrataListView : StrataUserControlBase
             if (columnIndex == 0)
             {
                 // Any state other than Unchecked, including indeterminate, counts as checked.
-                if (item.CheckedState != StrataCheckBoxState.Unchecked)
+                if (item.CheckedState != StrataCheckedState.Unchecked)
                 {
                     result.Add(item);
                 }
             }
             else
             {
-                if (item.SubItems[columnIndex - 1].CheckedState != StrataCheckBoxState.Unchecked)
+                if (item.SubItems[columnIndex - 1].CheckedState != StrataCheckedState.Unchecked)
                 {
                     result.Add(item);
                 }
