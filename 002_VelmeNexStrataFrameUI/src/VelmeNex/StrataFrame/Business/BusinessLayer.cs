@@ -156,7 +156,8 @@ namespace VelmeNex.StrataFrame.Business
         }
 
         /// <summary>
-        /// Replaces CurrentDataTable with the command's result and stands on its first row.
+        /// Replaces CurrentDataTable with the command's result and stands on its first row. The
+        /// result keeps every row it has: a join may repeat a key, so no key constraint is added.
         /// </summary>
         protected void FillDataTable(DbCommand command)
         {
@@ -164,7 +165,14 @@ namespace VelmeNex.StrataFrame.Business
             using (var cmd = DataSources.CreateCommand(DataSourceKey, command))
             using (var reader = cmd.ExecuteReader())
             {
-                table.Load(reader);
+                for (int i = 0; i < reader.FieldCount; i++)
+                    table.Columns.Add(table.Columns.Contains(reader.GetName(i)) ? null : reader.GetName(i), reader.GetFieldType(i));
+                var values = new object[reader.FieldCount];
+                while (reader.Read())
+                {
+                    reader.GetValues(values);
+                    table.Rows.Add(values);
+                }
             }
             _CurrentDataTable = table;
             _CurrentRowIndex = 0;
