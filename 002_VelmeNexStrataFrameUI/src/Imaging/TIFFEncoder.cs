@@ -88,8 +88,9 @@ namespace VelmeNex.StrataFrame.UI.Imaging
                 // Iterate pixels
                 for (int x = 0; x < width; x++)
                 {
-                    // Compute pixel brightness (i.e. total of Red, Green, and Blue values)
-                    pixelTotal = sourceBuffer[sourceIndex + 1] + sourceBuffer[sourceIndex + 2] + sourceBuffer[sourceIndex + 3];
+                    // Compute pixel brightness (i.e. total of Blue, Green and Red, the first three bytes of
+                    // each pixel in memory)
+                    pixelTotal = sourceBuffer[sourceIndex] + sourceBuffer[sourceIndex + 1] + sourceBuffer[sourceIndex + 2];
                     if (pixelTotal > threshold)
                     {
                         // pixelValue is the bit mask, moving from the most significant bit: 128
