@@ -1089,9 +1089,9 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                     PathGradientBrush _buttonCenter = new PathGradientBrush(_p);
 
                     _buttonCenter.InterpolationColors = _buttonCenterBlend;
-                    // The gradient centre moves 15% of its coordinates toward the origin. This
-                    // gives an up-left highlight, for example (20, 20) becomes (17, 17).
-                    _buttonCenter.CenterPoint = new PointF((_buttonCenter.CenterPoint.X - (_buttonCenter.CenterPoint.X * (float)0.15)), (_buttonCenter.CenterPoint.Y - (_buttonCenter.CenterPoint.Y * (float)0.15)));
+                    // The gradient centre moves 15% of the way toward the dot's top-left corner.
+                    // This gives an up-left highlight wherever the glyph is drawn.
+                    _buttonCenter.CenterPoint = new PointF((_buttonCenter.CenterPoint.X - ((_buttonCenter.CenterPoint.X - _innerBox.Left) * (float)0.15)), (_buttonCenter.CenterPoint.Y - ((_buttonCenter.CenterPoint.Y - _innerBox.Top) * (float)0.15)));
 
                     dc.FillPath(_buttonCenter, _p);
                     dc.DrawPath(_innerPen, _p);

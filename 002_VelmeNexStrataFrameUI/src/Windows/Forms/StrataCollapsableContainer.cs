@@ -150,7 +150,13 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
                     return;
                 }
 
+                // The change handler follows the collection once OnCreateControl has attached it.
+                _Actions.ActionItemValueChanged -= _Actions_ActionItemValueChanged;
                 _Actions = value;
+                if (_IsLoaded)
+                {
+                    AddHandlers();
+                }
             }
         }
 
@@ -648,6 +654,14 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
                 }
 
                 _ShowActionArea = value;
+                AdjustPadding();
+
+                // The collapsed height includes one pixel when the action area is hidden.
+                if (!_IsBodyShown)
+                {
+                    Height = CollapsedHeight;
+                }
+
                 Invalidate();
             }
         }
@@ -665,16 +679,11 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
                 AdjustPadding();
 
                 // When collapsed, the height must be recomputed here because the footer adds to or
-                // removes from the collapsed height; this repeats the formula in
-                // AdjustControlDimensionsToBodyState. _PreCollapseSize is not touched, so opening
+                // removes from the collapsed height. _PreCollapseSize is not touched, so opening
                 // still returns to the size saved at collapse.
                 if (!_IsBodyShown)
                 {
-                    var ph = HeaderTextArea.Height + (BUFFER + BUFFER);
-                    ph += _ShowActionArea ? 0 : 1;
-                    ph += _ShowNotificationArea ? NotificationArea.Height : 0;
-
-                    Height = ph;
+                    Height = CollapsedHeight;
                 }
 
                 Invalidate();
@@ -752,28 +761,20 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
         /// <summary>Will adjust the control's size based on whether or not the control state is collapsed or uncollapsed.</summary>
         private void AdjustControlDimensionsToBodyState()
         {
-            int ph;
-
             if (!_IsLoaded)
             {
                 return;
             }
 
-            // Collapsed height is the header text strip plus the two buffers, plus one pixel when
-            // the action area is hidden to keep the header line visible, plus the notification
-            // footer if shown. With the defaults (header 60, action area 30 shown, no footer) the
-            // strip is 60 - 30 - 4 = 26, so the height is 26 + 4 = 30.
             if (!_IsBodyShown)
             {
-                ph = HeaderTextArea.Height + (BUFFER + BUFFER) + (!_ShowActionArea ? 1 : 0);
-                ph += _ShowNotificationArea ? NotificationArea.Height : 0;
                 // The full size is remembered just before shrinking; opening puts back exactly
                 // this size, so any resize made while collapsed is lost on open.
                 _PreCollapseSize = Size;
 
                 Size = new Size(
                     Width,
-                    ph);
+                    CollapsedHeight);
             }
             else
             {
@@ -781,6 +782,21 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
                 // the control has never been collapsed.
                 Size = _PreCollapseSize;
                 Invalidate();
+            }
+        }
+
+        /// <summary>
+        /// Collapsed height is the header text strip plus the two buffers, plus one pixel when the
+        /// action area is hidden to keep the header line visible, plus the notification footer if
+        /// shown. With the defaults (header 60, action area 30 shown, no footer) the strip is
+        /// 60 - 30 - 4 = 26, so the height is 26 + 4 = 30.
+        /// </summary>
+        private int CollapsedHeight
+        {
+            get
+            {
+                return HeaderTextArea.Height + (BUFFER + BUFFER) + (!_ShowActionArea ? 1 : 0)
+                    + (_ShowNotificationArea ? NotificationArea.Height : 0);
             }
         }
 
@@ -1382,7 +1398,7 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
 
                 dc.DrawImage(_HeaderImage, 
                     2 + _HeaderImageOffset.X,
-                    h, 
+                    h + _HeaderImageOffset.Y, 
                     _HeaderImage.Width,
                     _HeaderImage.Height);
             }
