@@ -793,13 +793,14 @@ namespace VelmeNex.StrataFrame.UI.Collections
         /// </summary>
         public Boolean IsVisibile
             {
-            // There is no equality check. Every assignment raises ListItemChanged.
+            // There is no equality check. Every assignment raises ListItemChanged, as a change of
+            // dimension, since the rows below move.
             get { return _IsVisibile; }
             set
                 {
                 _IsVisibile = value;
 
-                OnListItemChanged(false);
+                OnListItemChanged(true);
                 }
             }
         #endregion

@@ -40,6 +40,14 @@ namespace VelmeNex.StrataFrame.UI.Collections
         public delegate void ListItemSelectedEventHandler(object sender,
                                                           ListItemSelectedEventArgs e);
 
+        /// <summary>
+        /// Defines how the <value>ListItemRemoved</value> event is handled.
+        /// </summary>
+        /// <param name="sender">The object that sent the request.</param>
+        /// <param name="e">The arguments for the event.</param>
+        public delegate void ListItemRemovedEventHandler(object sender,
+                                                         ListItemRemovedEventArgs e);
+
         #endregion
 
         #region Events
@@ -63,6 +71,11 @@ namespace VelmeNex.StrataFrame.UI.Collections
         /// An event that is fired when a item has been selected.
         /// </summary>
         public event ListItemSelectedEventHandler ListItemSelected;
+
+        /// <summary>
+        /// An event that is fired when an item has been removed from the collection.
+        /// </summary>
+        public event ListItemRemovedEventHandler ListItemRemoved;
 
         #endregion
 
@@ -393,11 +406,23 @@ namespace VelmeNex.StrataFrame.UI.Collections
         /// <param name="index">The index of the item to remove.</param>
         protected void RemoveItem(int index)
         {
-            // Release the handlers
-            RemoveItemHandler((StrataListViewItem)InnerList[index]);
+            // List.RemoveAt runs OnRemoveComplete, as RemoveAt and Remove do.
+            List.RemoveAt(index);
+        }
 
-            //Remove it
-            InnerList.RemoveAt(index);
+        /// <summary>
+        /// Called when an item has been removed, by whichever public method.
+        /// </summary>
+        protected override void OnRemoveComplete(int index, object value)
+        {
+            base.OnRemoveComplete(index, value);
+
+            // Release the handlers, so the removed item no longer reaches this collection
+            RemoveItemHandler((StrataListViewItem)value);
+            UpdateGroupedFlag();
+
+            if (ListItemRemoved != null)
+                ListItemRemoved(this, new ListItemRemovedEventArgs((StrataListViewItem)value));
         }
 
         /// <summary>

@@ -32,6 +32,12 @@ namespace VelmeNex.StrataFrame.UI.Collections
             // Collection<T>.Add goes through this override, so each Add overload below gets its
             // parent set.
             item.Parent = _Parent;
+
+            // A subitem added to an item that is already in a list gets its column here, as the
+            // list gives it to the subitems present when the item is inserted.
+            var columns = _Parent?.Parent?.Columns;
+            if (columns != null && columns.Count > 0)
+                item.Column = columns[index + 1];
         }
 
         /// <summary>

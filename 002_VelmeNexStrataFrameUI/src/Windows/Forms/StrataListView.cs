@@ -250,6 +250,25 @@ public class StrataListView : StrataUserControlBase
     private void _Items_ListItemsCleared(object sender, System.EventArgs e)
     {
         SetScrollValues();
+        Invalidate();
+    }
+
+    private void _Items_ListItemRemoved(object sender, ListItemRemovedEventArgs e)
+    {
+        if (_IsInUpdate)
+        {
+            return;
+        }
+
+        // The rows below the removed one move up, so the layout and the scroll range are rebuilt.
+        UpdateItemBounds();
+        SetScrollValues();
+        Invalidate();
+
+        if (e.Item.Selected)
+        {
+            OnSelectedItemChanged();
+        }
     }
 
     private void _Columns_ColumnValueChanged(object sender, System.EventArgs e)
@@ -265,6 +284,8 @@ public class StrataListView : StrataUserControlBase
         {
             _ap = new CoolBreezeTheme();
         }
+
+        Invalidate();
     }
 
     private void _Items_ListItemAdded(object sender, ListItemAddedEventArgs e)
@@ -280,16 +301,19 @@ public class StrataListView : StrataUserControlBase
 
     private void _Items_ListItemSelected(object sender, ListItemSelectedEventArgs e)
     {
-        // Shift-selection takes the first selected item (in collection order) as the anchor. It
-        // clears everything, then selects the inclusive range between the anchor and the clicked
-        // item. Example: anchor at index 7 and a click on index 3 select indices 3 through 7.
+        // Shift-selection takes the first other selected item (in collection order) as the
+        // anchor; the clicked item is already selected here. It clears everything, then selects
+        // the inclusive range between the anchor and the clicked item. Example: anchor at index 7
+        // and a click on index 3 select indices 3 through 7.
         if (_SupportMultiSelect && _IsShiftDown)
         {
-            // With nothing else selected, or a click on the anchor itself, no range is built and
-            // the click acts as a single selection.
-            if ((SelectedItems.Length > 0) && (SelectedItems[0] != e.Item))
+            var anchor = Array.Find(SelectedItems, item => item != e.Item);
+
+            // With nothing else selected no range is built and the click acts as a single
+            // selection.
+            if (anchor != null)
             {
-                var start = _Items.IndexOf(SelectedItems[0]);
+                var start = _Items.IndexOf(anchor);
                 var end = _Items.IndexOf(e.Item);
 
                 foreach (StrataListViewItem item in _Items)
@@ -407,6 +431,7 @@ public class StrataListView : StrataUserControlBase
         _Items.ListItemChanged += _Items_ListItemChanged;
         _Items.ListItemSelected += _Items_ListItemSelected;
         _Items.ListItemsCleared += _Items_ListItemsCleared;
+        _Items.ListItemRemoved += _Items_ListItemRemoved;
         _VScroll.Scroll += _VScroll_Scroll;
         _VScroll.GotFocus += _VScroll_GotFocus;
         _HScroll.Scroll += _HScroll_Scroll;
@@ -422,7 +447,7 @@ public class StrataListView : StrataUserControlBase
     {
         var result = false;
 
-        if (!_ColumnsClickable)
+        if (!_ShowHeader || !_ColumnsClickable)
         {
             return false;
         }
@@ -515,7 +540,7 @@ public class StrataListView : StrataUserControlBase
     {
         var selected = false;
 
-        if (!_ColumnsClickable)
+        if (!_ShowHeader || !_ColumnsClickable)
         {
             return false;
         }
@@ -726,7 +751,7 @@ public class StrataListView : StrataUserControlBase
     {
         var selected = false;
 
-        if (!_ColumnsClickable)
+        if (!_ShowHeader || !_ColumnsClickable)
         {
             return false;
         }
@@ -1007,6 +1032,7 @@ public class StrataListView : StrataUserControlBase
                     {
                         _Columns.ResetActiveSortColumn();
                         column.IsActiveSortColumn = true;
+                        column.SortDirection = StrataSortDirection.Ascending;
                         SortedDirection = StrataSortDirection.Ascending;
                     }
                     else
@@ -1165,6 +1191,14 @@ public class StrataListView : StrataUserControlBase
                 if (item.Bounds.Contains(e.Location))
                 {
                     result = true;
+
+                    // Without Ctrl, a click on a row that is already selected among others must
+                    // still raise the selection, which clears the others.
+                    if (!_IsCtrlDown && (SelectedItems.Length > 1))
+                    {
+                        item.SelectedRaw = false;
+                    }
+
                     // With Ctrl held, clicking a row toggles it. Without Ctrl the row is always
                     // selected.
                     item.Selected = _IsCtrlDown ? !item.Selected : true;
@@ -1286,6 +1320,7 @@ public class StrataListView : StrataUserControlBase
         _Items.ListItemChanged -= _Items_ListItemChanged;
         _Items.ListItemSelected -= _Items_ListItemSelected;
         _Items.ListItemsCleared -= _Items_ListItemsCleared;
+        _Items.ListItemRemoved -= _Items_ListItemRemoved;
         _VScroll.Scroll -= _VScroll_Scroll;
         _VScroll.GotFocus -= _VScroll_GotFocus;
         _HScroll.Scroll -= _HScroll_Scroll;
@@ -1488,7 +1523,7 @@ public class StrataListView : StrataUserControlBase
             if (_GroupCollapseButtonLocation == StrataListGroupCollapseButtonLocation.Left)
             {
                 // With the button on the left, the text begins 4 px after the button.
-                textArea = new Rectangle(group.ButtonBounds.Right + 4, renderBounds.Top, renderBounds.Width - renderBounds.Left - 4, renderBounds.Height);
+                textArea = new Rectangle(group.ButtonBounds.Right + 4, renderBounds.Top, renderBounds.Width - group.ButtonBounds.Right - 8, renderBounds.Height);
             }
             else
             {
@@ -1541,7 +1576,7 @@ public class StrataListView : StrataUserControlBase
         {
             if (_GroupCollapseButtonLocation == StrataListGroupCollapseButtonLocation.Left)
             {
-                textArea = new Rectangle(group.ButtonBounds.Right + 4, renderBounds.Top, renderBounds.Width - renderBounds.Left - 4, renderBounds.Height);
+                textArea = new Rectangle(group.ButtonBounds.Right + 4, renderBounds.Top, renderBounds.Width - group.ButtonBounds.Right - 8, renderBounds.Height);
             }
             else
             {
@@ -1677,7 +1712,7 @@ public class StrataListView : StrataUserControlBase
         {
             if (_GroupCollapseButtonLocation == StrataListGroupCollapseButtonLocation.Left)
             {
-                textArea = new Rectangle(group.ButtonBounds.Right + 4, renderBounds.Top, renderBounds.Width - renderBounds.Left - 4, renderBounds.Height);
+                textArea = new Rectangle(group.ButtonBounds.Right + 4, renderBounds.Top, renderBounds.Width - group.ButtonBounds.Right - 8, renderBounds.Height);
             }
             else
             {
@@ -2890,6 +2925,16 @@ public class StrataListView : StrataUserControlBase
         // Modifier state is taken from key events. Any key release clears both flags.
         _IsCtrlDown = e.Control;
         _IsShiftDown = e.Shift;
+
+        ManageKeystroke(e);
+    }
+
+    protected override bool IsInputKey(Keys keyData)
+    {
+        // The arrows move the selection, so they must reach OnKeyDown instead of moving focus.
+        var key = keyData & Keys.KeyCode;
+
+        return (key == Keys.Up) || (key == Keys.Down) || base.IsInputKey(keyData);
     }
 
     protected override void OnKeyUp(KeyEventArgs e)
@@ -3241,6 +3286,7 @@ public class StrataListView : StrataUserControlBase
         UpdateItemBounds();
         _VScroll.Value = _VScroll.Minimum;
         _HScroll.Value = _HScroll.Minimum;
+        _Columns.StartingLeft = -_HScroll.Value;
         SetScrollValues();
         Invalidate();
     }
@@ -3255,9 +3301,10 @@ public class StrataListView : StrataUserControlBase
 
         if (!RenderArea.Contains(shrunken))
         {
-            // The target scroll position leaves two rows of space above the item. A negative
-            // result has its sign flipped.
-            theoreticalMaximum = item.Bounds.Top - (_ItemHeight * 2);
+            // The target scroll position leaves two rows of space above the item; the bounds are
+            // on screen, so the current scroll value is added back. A negative result has its
+            // sign flipped.
+            theoreticalMaximum = item.Bounds.Top + _VScroll.Value - (_ItemHeight * 2);
 
             if (theoreticalMaximum < 0)
             {
@@ -3479,7 +3526,9 @@ public class StrataListView : StrataUserControlBase
             item.IsVisibile = true;
         }
 
-        UpdateItemBounds();
+        // The rows that remain are shown from the top, within their own scroll range.
+        _VScroll.Value = _VScroll.Minimum;
+        SetScrollValues();
         Invalidate();
     }
 
@@ -3505,7 +3554,9 @@ public class StrataListView : StrataUserControlBase
             }
         }
 
-        UpdateItemBounds();
+        // The rows that remain are shown from the top, within their own scroll range.
+        _VScroll.Value = _VScroll.Minimum;
+        SetScrollValues();
         Invalidate();
     }
 
@@ -3861,7 +3912,7 @@ public class StrataListView : StrataUserControlBase
             if (_Columns.Count > 0 && _StartFooterAtColumnIndex >= 0 && _StartFooterAtColumnIndex <= _Columns.Count - 1)
             {
                 int startingLeft = _Columns.GetStartingLeft(_StartFooterAtColumnIndex);
-                result = TotalWidthOfAllColumns - startingLeft -1;
+                result = TotalWidthOfAllColumns - startingLeft - _FooterXOffset - 1;
             }
 
             return result;
