@@ -88,8 +88,8 @@ namespace VelmeNex.StrataFrame.UI.Imaging
                 // Iterate pixels
                 for (int x = 0; x < width; x++)
                 {
-                    // Compute pixel brightness (i.e. total of Blue, Green and Red, the first three bytes of
-                    // each pixel in memory)
+                    // Compute pixel brightness (i.e. total of Blue, Green and Red, the first
+                    // three bytes of each pixel in memory)
                     pixelTotal = sourceBuffer[sourceIndex] + sourceBuffer[sourceIndex + 1] + sourceBuffer[sourceIndex + 2];
                     if (pixelTotal > threshold)
                     {

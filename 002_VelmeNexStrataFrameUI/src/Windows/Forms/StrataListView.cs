@@ -260,8 +260,7 @@ public class StrataListView : StrataUserControlBase
             return;
         }
 
-        // The rows below the removed one move up, so the layout and the scroll range are rebuilt.
-        UpdateItemBounds();
+        // The rows below the removed one move up; SetScrollValues lays them out again.
         SetScrollValues();
         Invalidate();
 
