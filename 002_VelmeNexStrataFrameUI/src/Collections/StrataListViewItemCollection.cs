@@ -183,11 +183,14 @@ namespace VelmeNex.StrataFrame.UI.Collections
             {
                 // This runs only when grouping is on, so an ungrouped list leaves Group null and
                 // the later item.Group dereference is skipped by the same showGroups and
-                // _IsGrouped checks.
+                // _IsGrouped checks. An item given the default group before the list was loaded,
+                // when that group was not yet in the collection, gets the collection's one.
+                // Bounds are cleared, so the items of a group skipped below as unused keep no row.
                 foreach (StrataListViewItem item in this)
                 {
-                    if (item.Group == null)
+                    if (item.Group == null || (item.Group.IsDefault && groups.IndexOf(item.Group) < 0))
                         item.Group = defaultGroup;
+                    item.Bounds = new Rectangle(0, 0, 0, 0);
                 }
             }
 

@@ -262,6 +262,64 @@ public class StrataListViewTests : IDisposable
     }
 
     [Fact]
+    public void ItemWithoutAGroupAddedBeforeTheFormShowsIsShownUnderTheDefaultGroup()
+    {
+        using var form = new Form { ClientSize = new Size(320, 240) };
+        var list = new TestList { Size = new Size(300, 200) };
+        list.Columns.Add(new StrataListViewColumn { Text = "Name", Width = 150 });
+        var herbs = new StrataListViewGroup("Herbs");
+        list.Groups.Add(herbs);
+        list.Items.Add(new StrataListViewItem("Basil", "") { Group = herbs });
+        var chicory = new StrataListViewItem("Chicory", "");
+        list.Items.Add(chicory);
+        form.Controls.Add(list);
+
+        form.Show();
+
+        Assert.Contains(chicory.Group, list.Groups.Cast<StrataListViewGroup>());
+        Assert.NotEqual(Rectangle.Empty, chicory.Bounds);
+        list.ClickAt(Centre(chicory));
+        Assert.Same(chicory, list.SelectedItems.Single());
+    }
+
+    [Fact]
+    public void RowsHiddenBySearchInAGroupWithNoMatchCanNotBeClicked()
+    {
+        var roots = new StrataListViewGroup("Roots");
+        var spices = new StrataListViewGroup("Spices");
+        _List.Groups.Add(roots);
+        _List.Groups.Add(spices);
+        var lovage = new StrataListViewItem("Lovage", "") { Group = roots };
+        var saffron = new StrataListViewItem("Saffron", "") { Group = spices };
+        _List.Items.Add(lovage);
+        _List.Items.Add(saffron);
+        _List.PaintToBitmap().Dispose();
+
+        _List.Search(0, "sa");
+        _List.PaintToBitmap().Dispose();
+        Assert.Equal(Rectangle.Empty, lovage.Bounds);
+        _List.ClickAt(Centre(saffron));
+        Assert.Same(saffron, _List.SelectedItems.Single());
+
+        _List.Search(5, "sa");
+        Assert.Equal(Rectangle.Empty, saffron.Bounds);
+    }
+
+    [Fact]
+    public void AClickOnTheScrollBarLeavesTheKeyboardWithTheList()
+    {
+        AddRows(30);
+        var bar = _List.Controls.OfType<VScrollBar>().Single();
+        var wndProc = typeof(Control).GetMethod("WndProc", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
+
+        // The left button goes down and up on the bar, as the window system sends it.
+        foreach (var message in new[] { 0x201, 0x202 })
+            wndProc.Invoke(bar, new object[] { Message.Create(bar.Handle, message, (IntPtr)1, (IntPtr)(100 << 16 | 5)) });
+
+        Assert.True(_List.Focused);
+    }
+
+    [Fact]
     public void HidingOneItemMovesTheRowsBelowUp()
     {
         AddRows(3);

@@ -135,9 +135,18 @@ public class StrataListView : StrataUserControlBase
     private bool _ShowNoListItemsMessage = true;
     private Font _TextFont = new("Segoe UI", 9, FontStyle.Regular, GraphicsUnit.Point);
     private ApplicationThemeSupport _ThemeSupport = ApplicationThemeSupport.Full;
-    private VScrollBar _VScroll = new();
+    private VScrollBar _VScroll = new ListVScrollBar();
 
     #endregion
+
+    /// <summary>
+    /// The list's vertical scroll bar, which a click does not select, as a Windows scroll bar
+    /// without a tab stop: a selected child would keep the focus from the list for good.
+    /// </summary>
+    private class ListVScrollBar : VScrollBar
+    {
+        public ListVScrollBar() => SetStyle(ControlStyles.Selectable, false);
+    }
 
     public StrataListView()
     {
@@ -239,8 +248,8 @@ public class StrataListView : StrataUserControlBase
 
     private void _VScroll_GotFocus(object sender, System.EventArgs e)
     {
-        // Clicking the scroll bar hands focus to the list so that keyboard and wheel input keep
-        // working.
+        // A click does not select the scroll bar (ListVScrollBar); should it get the focus in
+        // another way, it is handed to the list so that keyboard and wheel input keep working.
         if (!Focused)
         {
             Focus();
