@@ -154,6 +154,22 @@ public class StrataCollapsableContainerTests : IDisposable
     }
 
     [Fact]
+    public void CollapsedContainerFollowsItsFooterTextAndHeaderHeight()
+    {
+        var container = Show();
+        container.NotificationText = "Saved";
+        container.ShowNotificationArea = true;
+        container.IsBodyShown = false;
+
+        container.NotificationText = "Saved\nby\nthe\nserver";
+        Assert.True(container.Padding.Bottom > 40);
+        Assert.Equal(30 + container.Padding.Bottom, container.Height);
+
+        container.HeaderHeight = 80;
+        Assert.Equal(50 + container.Padding.Bottom, container.Height);
+    }
+
+    [Fact]
     public void HeaderImageOffsetMovesTheImageOnBothAxes()
     {
         var container = Show();

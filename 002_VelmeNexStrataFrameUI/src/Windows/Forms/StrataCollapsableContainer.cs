@@ -117,6 +117,7 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
                 }
 
                 _ActionFont = value;
+                Invalidate();
             }
         }
 
@@ -426,7 +427,7 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
                 }
 
                 _HeaderHeight = value;
-                AdjustPadding();
+                AdjustPaddingAndCollapsedHeight();
                 Invalidate();
             }
         }
@@ -585,7 +586,7 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
 
                 if (_ShowNotificationArea)
                 {
-                    AdjustPadding();
+                    AdjustPaddingAndCollapsedHeight();
                     Invalidate();
                 }
             }
@@ -620,7 +621,7 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
 
                 if (_ShowNotificationArea)
                 {
-                    AdjustPadding();
+                    AdjustPaddingAndCollapsedHeight();
                     Invalidate();
                 }
             }
@@ -654,14 +655,7 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
                 }
 
                 _ShowActionArea = value;
-                AdjustPadding();
-
-                // The collapsed height includes one pixel when the action area is hidden.
-                if (!_IsBodyShown)
-                {
-                    Height = CollapsedHeight;
-                }
-
+                AdjustPaddingAndCollapsedHeight();
                 Invalidate();
             }
         }
@@ -676,16 +670,7 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
                     return;
 
                 _ShowNotificationArea = value;
-                AdjustPadding();
-
-                // When collapsed, the height must be recomputed here because the footer adds to or
-                // removes from the collapsed height. _PreCollapseSize is not touched, so opening
-                // still returns to the size saved at collapse.
-                if (!_IsBodyShown)
-                {
-                    Height = CollapsedHeight;
-                }
-
+                AdjustPaddingAndCollapsedHeight();
                 Invalidate();
             }
         }
@@ -797,6 +782,21 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
             {
                 return HeaderTextArea.Height + (BUFFER + BUFFER) + (!_ShowActionArea ? 1 : 0)
                     + (_ShowNotificationArea ? NotificationArea.Height : 0);
+            }
+        }
+
+        /// <summary>
+        /// Adjusts the padding after a change to the header or the footer and, when collapsed, the
+        /// height, since the collapsed height includes both. _PreCollapseSize is not touched, so
+        /// opening still returns to the size saved at collapse.
+        /// </summary>
+        private void AdjustPaddingAndCollapsedHeight()
+        {
+            AdjustPadding();
+
+            if (!_IsBodyShown)
+            {
+                Height = CollapsedHeight;
             }
         }
 
