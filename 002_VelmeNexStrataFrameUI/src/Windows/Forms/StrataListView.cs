@@ -248,8 +248,9 @@ public class StrataListView : StrataUserControlBase
 
     private void _VScroll_GotFocus(object sender, System.EventArgs e)
     {
-        // A click does not select the scroll bar (ListVScrollBar); should it get the focus in
-        // another way, it is handed to the list so that keyboard and wheel input keep working.
+        // A click does not select the scroll bar (ListVScrollBar). Focus given to it in code is
+        // handed to the list, for the keyboard and the wheel, where the platform lets a container
+        // take the focus from its active child; Mono gives it back to the bar.
         if (!Focused)
         {
             Focus();
