@@ -167,6 +167,9 @@ public class StrataCollapsableContainerTests : IDisposable
 
         container.HeaderHeight = 80;
         Assert.Equal(50 + container.Padding.Bottom, container.Height);
+
+        container.ActionAreaHeight = 50;
+        Assert.Equal(30 + container.Padding.Bottom, container.Height);
     }
 
     [Fact]

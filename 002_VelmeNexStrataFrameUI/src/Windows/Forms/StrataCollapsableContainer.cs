@@ -173,6 +173,7 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
                 }
 
                 _ActionAreaHeight = value;
+                AdjustPaddingAndCollapsedHeight();
                 Invalidate();
             }
         }
