@@ -205,6 +205,31 @@ public class StrataListViewTests : IDisposable
     }
 
     [Fact]
+    public void AGroupRowScrolledBehindTheHeaderLeavesTheColumnGripToTheHeader()
+    {
+        var groupA = new StrataListViewGroup("A");
+        var groupB = new StrataListViewGroup("B");
+        _List.Groups.Add(groupA);
+        _List.Groups.Add(groupB);
+        for (int i = 0; i < 30; i++)
+        {
+            var item = new StrataListViewItem("item " + i, "") { Group = i < 5 ? groupA : groupB };
+            item.SubItems.Add(i.ToString());
+            _List.Items.Add(item);
+        }
+        _List.ScrollToBottom();
+        _List.PaintToBitmap().Dispose();
+        _List.EnsureVisible(_List.Items[6]);
+        _List.PaintToBitmap().Dispose();
+        Assert.True(groupB.Bounds.Contains(148, 12));
+
+        _List.Drag(new Point(148, 12), new Point(188, 12));
+
+        Assert.Equal(190, _List.Columns[0].Width);
+        Assert.False(groupB.IsCollapsed);
+    }
+
+    [Fact]
     public void CheckBoxRadioAndLinkClicksRaiseTheirEvents()
     {
         var check = new StrataListViewItem("check", "", StrataCheckBoxSupportType.TwoState, StrataCheckedState.Unchecked, true, null);

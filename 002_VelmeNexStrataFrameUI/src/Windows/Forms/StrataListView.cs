@@ -594,7 +594,7 @@ public class StrataListView : StrataUserControlBase
         {
             // A group button goes to Down only from Hover, so a press counts only after the mouse
             // move has highlighted that button.
-            if (group.Bounds.Contains(e.Location) && (group.ButtonState == StrataCollapsableButtonState.Hover))
+            if (IsOnGroupRow(group, e.Location) && (group.ButtonState == StrataCollapsableButtonState.Hover))
             {
                 group.ButtonState = StrataCollapsableButtonState.Down;
                 result = true;
@@ -610,6 +610,15 @@ public class StrataListView : StrataUserControlBase
         }
 
         return result;
+    }
+
+    /// <summary>
+    /// While the header is shown, a point on it is on no group row, so a group scrolled behind the
+    /// header does not take the mouse from the columns.
+    /// </summary>
+    private bool IsOnGroupRow(StrataListViewGroup group, Point location)
+    {
+        return group.Bounds.Contains(location) && !(_ShowHeader && ColumnArea.Contains(location));
     }
 
     private void ManageKeystroke(KeyEventArgs e)
@@ -814,7 +823,7 @@ public class StrataListView : StrataUserControlBase
 
         foreach (StrataListViewGroup group in _Groups)
         {
-            if (group.Bounds.Contains(e.Location) && (group.ButtonState == StrataCollapsableButtonState.Normal))
+            if (IsOnGroupRow(group, e.Location) && (group.ButtonState == StrataCollapsableButtonState.Normal))
             {
                 group.ButtonState = StrataCollapsableButtonState.Hover;
                 Cursor = Cursors.Hand;
@@ -826,12 +835,12 @@ public class StrataListView : StrataUserControlBase
 
             // A group whose button is no longer under the pointer is set back to Normal. The loop
             // runs on so every group is checked.
-            if (!group.Bounds.Contains(e.Location) && (group.ButtonState != StrataCollapsableButtonState.Normal))
+            if (!IsOnGroupRow(group, e.Location) && (group.ButtonState != StrataCollapsableButtonState.Normal))
             {
                 group.ButtonState = StrataCollapsableButtonState.Normal;
                 repaintRequired = true;
             }
-            else if (group.Bounds.Contains(e.Location) && (group.ButtonState != StrataCollapsableButtonState.Normal))
+            else if (IsOnGroupRow(group, e.Location) && (group.ButtonState != StrataCollapsableButtonState.Normal))
             {
                 result = true;
             }
@@ -1105,7 +1114,7 @@ public class StrataListView : StrataUserControlBase
         {
             // A collapse toggles only when the button was pressed down on this same group. A
             // release elsewhere does nothing.
-            if (group.Bounds.Contains(e.Location) && (group.ButtonState == StrataCollapsableButtonState.Down))
+            if (IsOnGroupRow(group, e.Location) && (group.ButtonState == StrataCollapsableButtonState.Down))
             {
                 group.ButtonState = StrataCollapsableButtonState.Normal;
                 result = true;
