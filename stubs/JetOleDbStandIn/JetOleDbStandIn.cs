@@ -129,17 +129,17 @@ namespace System.Data.OleDb
             }
         }
 
-        /// <summary>A value in its column's type: an empty text leaves a number or date empty.</summary>
+        /// <summary>
+        /// A value in its column's type: a null stays empty, a date comes as US text, and a text
+        /// that its column's type can't read, an empty one among them, is a type mismatch.
+        /// </summary>
         private static object Stored(object value, Type type)
         {
-            if (value is string text && type != typeof(string))
-            {
-                if (text.Length == 0)
-                    return DBNull.Value;
-                if (type == typeof(DateTime))
-                    return DateTime.ParseExact(text, "MM/dd/yyyy hh:mm:ss tt", CultureInfo.CurrentCulture);
-            }
-            return Convert.ChangeType(value, type, CultureInfo.CurrentCulture);
+            if (value is DBNull)
+                return value;
+            if (value is string text && type == typeof(DateTime))
+                return DateTime.Parse(text, CultureInfo.InvariantCulture);
+            return Convert.ChangeType(value, type, CultureInfo.InvariantCulture);
         }
     }
 

@@ -1,5 +1,7 @@
+Imports System.Globalization
 Imports System.IO
 Imports System.Linq
+Imports System.Threading
 Imports VelmeNex.StrataFrame.Tools
 
 Public Class ExcelHelperTests
@@ -31,6 +33,31 @@ Public Class ExcelHelperTests
         Assert.Equal(ColumnNames(zips.CurrentDataTable), withoutHeader.Rows(0).ItemArray)
         Assert.Equal(3, withoutHeader.Rows.Count)
         Assert.Equal("Pike Street", withoutHeader.Rows(2)("F9"))
+    End Sub
+
+    <Fact>
+    Public Sub AnAfternoonDateExportedWithoutDayPeriodsKeepsItsTimeAndAnEmptyDateStaysEmpty()
+        Dim provinces As New ProvinceBO()
+        provinces.NewRow()
+        provinces.pv_created = New DateTime(2026, 12, 16, 14, 5, 9)
+        provinces.NewRow()
+        Dim workbook As String = Path.Combine(Path.GetTempPath(), "velmenex-tests-" & Guid.NewGuid().ToString("N") & ".xls")
+        Dim culture As CultureInfo = CType(CultureInfo.InvariantCulture.Clone(), CultureInfo)
+        culture.DateTimeFormat.AMDesignator = ""
+        culture.DateTimeFormat.PMDesignator = ""
+        Dim saved As CultureInfo = Thread.CurrentThread.CurrentCulture
+
+        Thread.CurrentThread.CurrentCulture = culture
+        Try
+            ExcelHelper.ExportToExcel(provinces, workbook)
+        Finally
+            Thread.CurrentThread.CurrentCulture = saved
+        End Try
+        Dim imported As DataTable = ExcelHelper.ImportExcel(workbook, True, 0)
+        File.Delete(workbook)
+
+        Assert.Equal(New DateTime(2026, 12, 16, 14, 5, 9), imported.Rows(0)("pv_created"))
+        Assert.Equal(DBNull.Value, imported.Rows(1)("pv_created"))
     End Sub
 
 End Class

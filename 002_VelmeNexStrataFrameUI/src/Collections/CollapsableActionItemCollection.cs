@@ -111,6 +111,15 @@ namespace VelmeNex.StrataFrame.UI.Collections
             RemoveHandlersFromItem(this[index]);
             base.RemoveItem(index);
         }
+        /// <summary>
+        /// A replaced item is released and its replacement relayed, as on removal and insert.
+        /// </summary>
+        protected override void SetItem(int index, CollapsableActionItem item)
+        {
+            RemoveHandlersFromItem(this[index]);
+            base.SetItem(index, item);
+            AddHandlersToItem(item);
+        }
         #endregion
 
         #region Public Properties

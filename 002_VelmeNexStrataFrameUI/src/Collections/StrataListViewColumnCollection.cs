@@ -95,6 +95,17 @@ namespace VelmeNex.StrataFrame.UI.Collections
             RemoveItemHandlers(this[index]);
             base.RemoveItem(index);
         }
+        /// <summary>
+        /// A replaced column is released; its replacement is wired and placed at its index.
+        /// </summary>
+        protected override void SetItem(int index, StrataListViewColumn item)
+        {
+            RemoveItemHandlers(this[index]);
+            AddItemHandlers(item);
+            base.SetItem(index, item);
+            item.Parent = this;
+            item.SetBounds(_StartingLeft + GetStartingLeft(index), _ColumnHeight);
+        }
         #endregion
         #region Public Properties
         /// <summary>

@@ -43,8 +43,9 @@ namespace VelmeNex.StrataFrame.UI.Collections
             }
         }
         /// <summary>
-        /// When parented, setting a new state first resets every group in the collection, this one
-        /// included, so at most one group keeps a non-normal button state.
+        /// When parented, setting a non-normal state first resets every group in the collection,
+        /// this one included, so at most one group keeps a non-normal button state. A reset to
+        /// Normal resets nothing more, so it does not come back here for the same group.
         /// </summary>
         internal StrataCollapsableButtonState ButtonState
         {
@@ -53,7 +54,7 @@ namespace VelmeNex.StrataFrame.UI.Collections
             {
                 if (_ButtonState == value)
                     return;
-                if (_Parent != null)
+                if (_Parent != null && value != StrataCollapsableButtonState.Normal)
                     _Parent.ResetAllButtonStates();
                 _ButtonState = value;
             }

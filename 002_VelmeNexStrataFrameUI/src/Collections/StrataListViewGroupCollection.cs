@@ -33,8 +33,8 @@ namespace VelmeNex.StrataFrame.UI.Collections
         #endregion
         #region Protected Methods
         /// <summary>
-        /// Only inserts through the base list pass here; Add writes to InnerList directly, so
-        /// groups added through Add get no Parent and their button-state reset does nothing.
+        /// Only inserts through the base list pass here; Add writes to InnerList directly and sets
+        /// the Parent itself.
         /// </summary>
         protected override void OnInsert(int index, object value)
         {
@@ -50,6 +50,7 @@ namespace VelmeNex.StrataFrame.UI.Collections
         public void Add(StrataListViewGroup item)
         {
             InnerList.Add(item);
+            item.Parent = this;
             if(_AllowSorting)
             {
                 _Sorter.SortDirection = _SortDirection;

@@ -128,11 +128,11 @@ namespace VelmeNex.StrataFrame.UI.Collections
             {
                 if (subItem != item)
                 {
-                    // Column 0 is the item itself and column n maps to SubItems[n - 1], so an item
-                    // with fewer subitems than columnIndex throws here.
+                    // Column 0 is the item itself and column n maps to SubItems[n - 1]; an item
+                    // with fewer subitems than columnIndex has no radio there.
                     if (columnIndex == 0)
                         subItem.ResetRadioButtonStatus();
-                    else
+                    else if (columnIndex <= subItem.SubItems.Count)
                         subItem.SubItems[columnIndex - 1].ResetRadioButtonStatus();
                 }
             }
@@ -433,8 +433,6 @@ namespace VelmeNex.StrataFrame.UI.Collections
         /// </summary>
         protected override void OnClearComplete()
         {
-            // OnClear already raises ListItemsCleared, so listeners receive it twice for one
-            // Clear.
             base.OnClearComplete();
             OnListItemsCleared();
         }
@@ -476,7 +474,6 @@ namespace VelmeNex.StrataFrame.UI.Collections
             // The base call comes after the handlers are released so that items removed from the
             // list no longer forward their events here.
             base.OnClear();
-            OnListItemsCleared();
         }
 
         /// <summary>

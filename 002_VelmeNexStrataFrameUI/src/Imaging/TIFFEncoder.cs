@@ -124,6 +124,10 @@ namespace VelmeNex.StrataFrame.UI.Imaging
             // Unlock destination bitmap
             destination.UnlockBits(destinationData);
 
+            // The 32bpp copy made above is no longer needed; the caller's bitmap stays theirs.
+            if (source != original)
+                source.Dispose();
+
             return destination;
         }
 
@@ -159,7 +163,9 @@ namespace VelmeNex.StrataFrame.UI.Imaging
             if (!File.Exists(pathAndFileName))
                 return new Image[] { };
 
-            return ExtractFramesToUniqueImages(Image.FromFile(pathAndFileName));
+            // The pages are copies, so the image loaded here is released once they are made.
+            using (Image image = Image.FromFile(pathAndFileName))
+                return ExtractFramesToUniqueImages(image);
         }
 
         /// <summary>
@@ -299,11 +305,9 @@ namespace VelmeNex.StrataFrame.UI.Imaging
         /// </param>
         public static bool Save(Image[] images, string pathAndFileName, bool optimizeForFaxing)
         {
-            // FileMode.Create truncates an existing file; the stream is not closed if Save throws.
-            System.IO.FileStream outputFile = new System.IO.FileStream(pathAndFileName, System.IO.FileMode.Create, System.IO.FileAccess.ReadWrite);
-            bool success = Save(images, outputFile, optimizeForFaxing);
-            outputFile.Close();
-            return success;
+            // FileMode.Create truncates an existing file; the stream is closed even if Save throws.
+            using (System.IO.FileStream outputFile = new System.IO.FileStream(pathAndFileName, System.IO.FileMode.Create, System.IO.FileAccess.ReadWrite))
+                return Save(images, outputFile, optimizeForFaxing);
         }
 
         #endregion

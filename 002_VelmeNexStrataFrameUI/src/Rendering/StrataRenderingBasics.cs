@@ -985,8 +985,7 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                 if (showPercent == true)
                 {
                     float percentFontSize = SystemFonts.DefaultFont.Size;
-                    // This font is replaced inside the loop without being disposed. Only the last
-                    // one created is disposed below.
+                    // Each font the loop replaces is disposed; the last one is disposed below.
                     Font _percentFont = new Font(SystemFonts.DefaultFont, FontStyle.Regular);
                     // The font shrinks in 0.5-point steps until its line height fits the filled
                     // rectangle's height. That height equals the bar height, even when little of
@@ -994,6 +993,7 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                     while (_percentFont.Height > _progressRect.Height)
                     {
                         percentFontSize = percentFontSize - 0.5F;
+                        _percentFont.Dispose();
                         _percentFont = new Font(SystemFonts.DefaultFont.FontFamily, percentFontSize, FontStyle.Regular, SystemFonts.DefaultFont.Unit);
                     }
 
@@ -1157,6 +1157,8 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                 dc.DrawRectangle(dropDownBorder, dropDownArea);
 
                 _dropDownBackground.Dispose();
+                _topPoolBrush.Dispose();
+                _bottomPoolBrush.Dispose();
                 dropDownBorder.Dispose();
             }
 

@@ -127,6 +127,26 @@ public class StrataCollapsableContainerTests : IDisposable
     }
 
     [Fact]
+    public void AnActionReplacedThroughTheIndexerIsFollowedAndTheOneItReplacedIsNot()
+    {
+        var container = Show();
+        container.Actions.Add(new CollapsableActionItem { Text = "Old" });
+        var old = container.Actions[0];
+        var item = new CollapsableActionItem { Text = "Go" };
+        container.Actions[0] = item;
+        var relayed = new List<string>();
+        container.Actions.ActionItemValueChanged += i => relayed.Add(i.Text);
+        container.PaintToBitmap().Dispose();
+
+        container.ClickAt(new Point(item.Bounds.Left + item.Bounds.Width / 2, item.Bounds.Top + item.Bounds.Height / 2));
+        item.Enabled = false;
+        old.Text = "Old again";
+
+        Assert.Equal(VelmeNex.StrataFrame.UI.Rendering.Enums.StrataElementStatus.Normal, item.Status);
+        Assert.DoesNotContain("Old again", relayed);
+    }
+
+    [Fact]
     public void NotificationFooterTakesBottomPaddingAndPaintsItsBackColour()
     {
         var container = Show();

@@ -230,6 +230,80 @@ public class StrataListViewTests : IDisposable
     }
 
     [Fact]
+    public void HoveringOneGroupRowAfterAnotherLeavesOnlyTheLastHighlighted()
+    {
+        var groupA = new StrataListViewGroup("A");
+        var groupB = new StrataListViewGroup("B");
+        _List.Groups.Add(groupA);
+        _List.Groups.Add(groupB);
+        _List.Items.Add(new StrataListViewItem("a1", "") { Group = groupA });
+        _List.Items.Add(new StrataListViewItem("b1", "") { Group = groupB });
+        // The collapse button of B, on the left of its row.
+        int[] ButtonOfB()
+        {
+            using var bitmap = _List.PaintToBitmap();
+            return Enumerable.Range(groupB.Bounds.Left, 40).SelectMany(x => Enumerable.Range(groupB.Bounds.Top, groupB.Bounds.Height)
+                .Select(y => bitmap.GetPixel(x, y).ToArgb())).ToArray();
+        }
+        var normal = ButtonOfB();
+        var b = new Point(groupB.Bounds.Left + 60, groupB.Bounds.Top + groupB.Bounds.Height / 2);
+
+        _List.MoveTo(b);
+        Assert.NotEqual(normal, ButtonOfB());
+        _List.MoveTo(new Point(groupA.Bounds.Left + 60, groupA.Bounds.Top + groupA.Bounds.Height / 2));
+        Assert.Equal(normal, ButtonOfB());
+
+        _List.ClickAt(b);
+        Assert.True(groupB.IsCollapsed);
+    }
+
+    [Fact]
+    public void AColumnReplacedByNameTakesItsPlaceAndReportsItsWidth()
+    {
+        _List.Columns[0].Name = "Name";
+        var old = _List.Columns[0];
+        var name = new StrataListViewColumn { Name = "Name", Text = "Name", Width = 150 };
+        var reported = new System.Collections.Generic.List<object>();
+        _List.Columns.ColumnValueChanged += (s, e) => reported.Add(s);
+
+        _List.Columns["Name"] = name;
+        Assert.Same(_List.Columns, name.Parent);
+        Assert.Equal(new Rectangle(0, 0, 150, 24), name.Bounds);
+        name.Width = 120;
+        old.Width = 10;
+
+        Assert.Equal(new object[] { name }, reported);
+        Assert.Equal(120, _List.Columns[1].Bounds.Left);
+    }
+
+    [Fact]
+    public void ASelectionWithinTheDelayOfAnotherRaisesTheEventOnceTheDelayAfterItself()
+    {
+        AddRows(2);
+        var raised = 0;
+        _List.SelectedItemChanged += (s, e) => raised++;
+        _List.SelectionDelay = true;
+        _List.SelectionDelayTimeout = 600;
+        void PumpFor(int milliseconds)
+        {
+            var end = DateTime.Now.AddMilliseconds(milliseconds);
+            while (DateTime.Now < end)
+            {
+                Application.DoEvents();
+                System.Threading.Thread.Sleep(10);
+            }
+        }
+
+        _List.ClickAt(Centre(_List.Items[0]));
+        PumpFor(300);
+        _List.ClickAt(Centre(_List.Items[1]));
+        PumpFor(450);
+        Assert.Equal(0, raised);
+        PumpFor(400);
+        Assert.Equal(1, raised);
+    }
+
+    [Fact]
     public void CheckBoxRadioAndLinkClicksRaiseTheirEvents()
     {
         var check = new StrataListViewItem("check", "", StrataCheckBoxSupportType.TwoState, StrataCheckedState.Unchecked, true, null);
@@ -254,6 +328,28 @@ public class StrataListViewTests : IDisposable
         Assert.Equal(StrataCheckedState.Checked, check.CheckedState);
         Assert.Equal(StrataRadioState.Unchecked, radioA.RadioState);
         Assert.Same(link, _List.SelectedItems.Single());
+    }
+
+    [Fact]
+    public void ARadioInAColumnClearsTheOthersPastAnItemWithoutThatColumn()
+    {
+        StrataListViewItem Radio(string text, StrataRadioState state)
+        {
+            var item = new StrataListViewItem(text, "");
+            item.SubItems.Add("", "", StrataRadioSupportType.Normal, state);
+            item.SubItems[0].UseColumnItemBoundsForCheckBoxSelection = true;
+            _List.Items.Add(item);
+            return item;
+        }
+        var first = Radio("first", StrataRadioState.Unchecked);
+        _List.Items.Add(new StrataListViewItem("no sub-items", ""));
+        var last = Radio("last", StrataRadioState.Checked);
+        _List.PaintToBitmap().Dispose();
+
+        _List.ClickAt(new Point(200, Centre(first).Y));
+
+        Assert.Equal(StrataRadioState.Checked, first.SubItems[0].RadioState);
+        Assert.Equal(StrataRadioState.Unchecked, last.SubItems[0].RadioState);
     }
 
     [Fact]

@@ -1251,8 +1251,7 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
             size                 = dc.MeasureString(item.Text, _ActionFont, new Size(item.Bounds.Width, item.Bounds.Height), format);
             itemWidth            = _AutoSizeActionItems ? (int)Math.Ceiling(size.Width) : _ActionItemWidth;
 
-            // A new bitmap is made each paint; it is passed on for drawing and is not disposed
-            // here.
+            // A new bitmap is made each paint; it is passed on for drawing and disposed after.
             itemImage = new Bitmap(StrataRenderingBasics.CheckBoxSize.Width, StrataRenderingBasics.CheckBoxSize.Height);
             var gp = Graphics.FromImage(itemImage);
 
@@ -1274,6 +1273,7 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
 
             RenderActionItem_Single(dc, item, itemImage, format, size, StrataRenderingBasics.CheckBoxSize);
 
+            itemImage.Dispose();
             format.Dispose();
         }
 

@@ -36,11 +36,12 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
     }
 
     /// <summary>
-    /// This explicit IDisposable.Dispose only empties the list; it does not call Dispose(bool), so
-    /// the designer container built in InitializeComponent is not released through this path.
+    /// This explicit IDisposable.Dispose empties the list, then disposes the component as
+    /// Component.Dispose does, through Dispose(bool).
     /// </summary>
     void System.IDisposable.Dispose() { 
 			this._Containers.Clear();
+			base.Dispose();
 		}
 
 		/// <summary>

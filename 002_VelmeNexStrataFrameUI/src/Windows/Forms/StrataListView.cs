@@ -448,6 +448,9 @@ public class StrataListView : StrataUserControlBase
 
     private void CreateSelectionDelayThread()
     {
+        // One timer at a time: a selection within the delay replaces the timer of the one before,
+        // so the callback's timer is always the one that fired.
+        _SelectionDelayThread?.Dispose();
         _SelectionDelayThread = new Timer(OnSelectedItemChangedThreaded, null, _SelectionDelayTimeout, Timeout.Infinite);
         Invalidate();
     }
@@ -2704,7 +2707,7 @@ public class StrataListView : StrataUserControlBase
         // its width.
         if (_VScroll.Visible)
         {
-            theoreticalMaximum -= _VScroll.Width;
+            theoreticalMaximum += _VScroll.Width;
         }
 
         _HScroll.SmallChange = _ItemHeight;

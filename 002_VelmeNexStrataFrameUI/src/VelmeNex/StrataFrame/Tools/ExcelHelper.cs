@@ -1,5 +1,6 @@
 using VelmeNex.StrataFrame.Business;
 using System;
+using System.Globalization;
 using System.Text;
 using System.Data.OleDb;
 using System.Data;
@@ -84,11 +85,12 @@ namespace VelmeNex.StrataFrame.Tools
                     }
                     else if (colType == typeof(DateTime))
                     {
-                        // Check for null value
+                        // Check for null value; an empty date goes in as a null, which a date
+                        // column takes, and a date as invariant text, whatever the culture.
                         if (row.CurrentRow.IsNull(currentColumn))
-                            value = string.Empty;
+                            value = DBNull.Value;
                         else
-                            value = ((DateTime)row.CurrentRow[currentColumn]).ToString("MM/dd/yyyy hh:mm:ss tt");
+                            value = ((DateTime)row.CurrentRow[currentColumn]).ToString("MM/dd/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture);
                     }
                     else
                     {
@@ -190,20 +192,21 @@ namespace VelmeNex.StrataFrame.Tools
             if (File.Exists(outputPathAndFileName))
                 File.Delete(outputPathAndFileName);
 
-            //Create a new OLEDB connection object
-            OleDbConnection connection = new OleDbConnection(ConnectionString);
+            //Create a new OLEDB connection object; it is released even if a statement fails
+            using (OleDbConnection connection = new OleDbConnection(ConnectionString))
+            {
+                // Open connection to excel
+                connection.Open();
 
-            // Open connection to excel
-            connection.Open();
+                // Create the headers
+                ExportToExcel_CreateTable(connection, businessObject);
 
-            // Create the headers
-            ExportToExcel_CreateTable(connection, businessObject);
+                // Add the rows
+                ExportToExcel_AddRows(connection, businessObject);
 
-            // Add the rows
-            ExportToExcel_AddRows(connection, businessObject);
-
-            // Close the connection
-            connection.Close();
+                // Close the connection
+                connection.Close();
+            }
         }
 
         /// <summary>
@@ -225,36 +228,41 @@ namespace VelmeNex.StrataFrame.Tools
             OleDbCommand cmdSelect = new OleDbCommand();
             DataTable retTable = new DataTable();
             string sheetName = null;
+            DataTable dtTablesList = null;
+            OleDbDataAdapter dataAdapter = null;
 
             //open the excel connection
             connection = new OleDbConnection(string.Format(@"Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0};Extended Properties='Excel 8.0;HDR={1};IMEX=1'", ExcelFilename, hasHeader ? "YES" : "NO"));
 
-            // Open the connection
-            connection.Open();
+            try
+            {
+                // Open the connection
+                connection.Open();
 
-            cmdSelect.Connection = connection;
+                cmdSelect.Connection = connection;
 
-            //get the table name of the requested worksheet
-            DataTable dtTablesList = connection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, null);
+                //get the table name of the requested worksheet
+                dtTablesList = connection.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, null);
 
-            // sheetIndex indexes the schema rows as returned by the provider, which need not match
-            // the tab order in the workbook; an index past the end throws.
-            sheetName = (string)dtTablesList.Rows[sheetIndex]["Table_Name"];
+                // sheetIndex indexes the schema rows as returned by the provider, which need not
+                // match the tab order in the workbook; an index past the end throws.
+                sheetName = (string)dtTablesList.Rows[sheetIndex]["Table_Name"];
 
-            // Open a new dataAdapter
-            OleDbDataAdapter dataAdapter = new OleDbDataAdapter(string.Format(@"SELECT * FROM [{0}]", sheetName), connection);
+                // Open a new dataAdapter
+                dataAdapter = new OleDbDataAdapter(string.Format(@"SELECT * FROM [{0}]", sheetName), connection);
 
-            // Get all the data
-            dataAdapter.Fill(retTable);
-
-            // Clean up
-            connection.Close();
-            // None of this cleanup runs if Open, Fill or the schema lookup throws, so the
-            // connection stays open in that case.
-            connection.Dispose();
-            dataAdapter.Dispose();
-            cmdSelect.Dispose();
-            dtTablesList.Dispose();
+                // Get all the data
+                dataAdapter.Fill(retTable);
+            }
+            finally
+            {
+                // Clean up, also when Open, Fill or the schema lookup throws
+                connection.Close();
+                connection.Dispose();
+                dataAdapter?.Dispose();
+                cmdSelect.Dispose();
+                dtTablesList?.Dispose();
+            }
 
             return retTable;
         }
