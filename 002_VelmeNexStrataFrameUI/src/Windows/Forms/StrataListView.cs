@@ -1368,6 +1368,7 @@ public class StrataListView : StrataUserControlBase
         }
 
         background.Dispose();
+        border.Dispose();
         dc.Restore(gs);
     }
 
@@ -1665,7 +1666,7 @@ public class StrataListView : StrataUserControlBase
                 switch (group.Alignment)
                 {
                     case StringAlignment.Near:
-                        if (_GroupCollapseButtonLocation == StrataListGroupCollapseButtonLocation.Left)
+                        if (_GroupCollapseButtonLocation == StrataListGroupCollapseButtonLocation.Right)
                         {
                             dc.DrawLine(border, textArea.Left + textSize.Width + 2, lineLeft, group.ButtonBounds.Left - 4, lineLeft);  // Line Beside
                         }
@@ -1677,7 +1678,7 @@ public class StrataListView : StrataUserControlBase
                         break;
 
                     case StringAlignment.Center:
-                        if (_GroupCollapseButtonLocation == StrataListGroupCollapseButtonLocation.Left)
+                        if (_GroupCollapseButtonLocation == StrataListGroupCollapseButtonLocation.Right)
                         {
                             dc.DrawLine(border, textArea.Left + 2, lineLeft, lineRight - (textSize.Width / 2) - 4, lineLeft); // Line Left
                             dc.DrawLine(border, lineRight + (textSize.Width / 2) + 4, lineLeft, group.ButtonBounds.Left - 4, lineLeft); // Line Right
@@ -1691,7 +1692,7 @@ public class StrataListView : StrataUserControlBase
                         break;
 
                     case StringAlignment.Far:
-                        if (_GroupCollapseButtonLocation == StrataListGroupCollapseButtonLocation.Left)
+                        if (_GroupCollapseButtonLocation == StrataListGroupCollapseButtonLocation.Right)
                         {
                             dc.DrawLine(border, textArea.Left + 2, lineLeft, textArea.Right - textSize.Width - 4, lineLeft);  // Line Beside
                         }
@@ -1703,7 +1704,7 @@ public class StrataListView : StrataUserControlBase
                         break;
 
                     default:
-                        if (_GroupCollapseButtonLocation == StrataListGroupCollapseButtonLocation.Left)
+                        if (_GroupCollapseButtonLocation == StrataListGroupCollapseButtonLocation.Right)
                         {
                             dc.DrawLine(border, textArea.Left + textSize.Width + 2, lineLeft, group.ButtonBounds.Left - 4, lineLeft);  // Line Beside
                         }
@@ -1939,6 +1940,7 @@ public class StrataListView : StrataUserControlBase
             if (background == null)
             {
                 // User is operating in invisible mode ... show users back back color in all signs save text, highlight when selected only for text
+                text.Dispose();
                 text = parent.Selected && (_RowSelectionOpacity > 50) ? new SolidBrush(_ap.ToolstripDropDownTextOver) : new SolidBrush(item.TextColor);
                 background = new SolidBrush(Color.FromArgb(_ShowDistinctGroupingsOnSelection ? (_RowSelectionOpacity - 50 > 0 ? _RowSelectionOpacity - 50 : 0) : _RowSelectionOpacity, _ap.ToolstripDropDownOverGradientEnd));
             }
@@ -2494,6 +2496,8 @@ public class StrataListView : StrataUserControlBase
             // The header image is drawn 2 px from the left edge and centred vertically.
             dc.DrawImage(headerDitherImage, 2 + renderArea.Left, renderArea.Top + ((renderArea.Height - headerImage.Height) / 2), headerImage.Width, headerImage.Height);
             headerDitherImage.Dispose();
+            // The image list hands out a new bitmap on each access, also when it is not dithered.
+            headerImage.Dispose();
         }
 
         dc.DrawString(item.HeaderText, _HeaderFont, text, textArea, format);
@@ -2886,7 +2890,8 @@ public class StrataListView : StrataUserControlBase
             // Fonts are disposed only on explicit disposal, not during finalisation.
             _ColumnFont.Dispose();
             _TextFont.Dispose();
-            _ColumnFont.Dispose();
+            _FooterFont.Dispose();
+            _GroupFont.Dispose();
             _HeaderFont.Dispose();
 
             _CustomFonts.Clear();
