@@ -308,7 +308,7 @@ Public Class ZipCodesBO
         Return New StrataFrame.Business.CheckFieldSecurityEventArgs(Of ZipCodesBOFieldNames)(Field, CustomField, PermissionKey, Perm)
     End Function
 
-    Public Event CheckFieldSecurity(ByVal sender As Object, ByVal e As StrataFrame.Business.CheckFieldSecurityEventArgs(Of ZipCodesBOFieldNames))
+    Public Shadows Event CheckFieldSecurity(ByVal sender As Object, ByVal e As StrataFrame.Business.CheckFieldSecurityEventArgs(Of ZipCodesBOFieldNames))
 
     Protected Overrides Sub OnCheckFieldSecurity(ByVal e As StrataFrame.Business.CheckFieldSecurityEventArgsBase)
        ' The cast holds only because CreateNewFieldSecurityEventArgs always builds this exact
@@ -406,15 +406,15 @@ Public Class ZipCodesBO
         _FieldNativeDbTypes = New System.Collections.Generic.Dictionary(Of String, Integer)(9) ' 9 elements in this dictionary.
             ' zip_Street carries a different code from the other text fields, in line with its
             ' distinct DbType above.
-            _FieldNativeDbTypes.Add("zip_pk",8)
-            _FieldNativeDbTypes.Add("zip_Code",22)
-            _FieldNativeDbTypes.Add("zip_AreaCode",22)
-            _FieldNativeDbTypes.Add("zip_City",22)
-            _FieldNativeDbTypes.Add("zip_State",22)
-            _FieldNativeDbTypes.Add("zip_FIPS",22)
-            _FieldNativeDbTypes.Add("zip_Type",8)
-            _FieldNativeDbTypes.Add("zip_country_pk",8)
-            _FieldNativeDbTypes.Add("zip_Street",12)
+            _FieldNativeDbTypes.Add("zip_pk",CInt(SqlDbType.Int))
+            _FieldNativeDbTypes.Add("zip_Code",CInt(SqlDbType.VarChar))
+            _FieldNativeDbTypes.Add("zip_AreaCode",CInt(SqlDbType.VarChar))
+            _FieldNativeDbTypes.Add("zip_City",CInt(SqlDbType.VarChar))
+            _FieldNativeDbTypes.Add("zip_State",CInt(SqlDbType.VarChar))
+            _FieldNativeDbTypes.Add("zip_FIPS",CInt(SqlDbType.VarChar))
+            _FieldNativeDbTypes.Add("zip_Type",CInt(SqlDbType.Int))
+            _FieldNativeDbTypes.Add("zip_country_pk",CInt(SqlDbType.Int))
+            _FieldNativeDbTypes.Add("zip_Street",CInt(SqlDbType.NVarChar))
         
         _FieldPermissionKeys = New System.Collections.Generic.Dictionary(Of String, String)(9) ' 9 elements in this dictionary.
         
@@ -537,30 +537,28 @@ Public Class ZipCodesBO
         End Sub
 
         Public Overrides Function GetValue(ByVal component As Object) As Object
-            Dim loValue As Object
             Select Case MyBase.Field
                 Case ZipCodesBOFieldNames.zip_pk
-                    loValue = CType(component, ZipCodesBO).zip_pk
+                    Return CType(component, ZipCodesBO).zip_pk
                 Case ZipCodesBOFieldNames.zip_Code
-                    loValue = CType(component, ZipCodesBO).zip_Code
+                    Return CType(component, ZipCodesBO).zip_Code
                 Case ZipCodesBOFieldNames.zip_AreaCode
-                    loValue = CType(component, ZipCodesBO).zip_AreaCode
+                    Return CType(component, ZipCodesBO).zip_AreaCode
                 Case ZipCodesBOFieldNames.zip_City
-                    loValue = CType(component, ZipCodesBO).zip_City
+                    Return CType(component, ZipCodesBO).zip_City
                 Case ZipCodesBOFieldNames.zip_State
-                    loValue = CType(component, ZipCodesBO).zip_State
+                    Return CType(component, ZipCodesBO).zip_State
                 Case ZipCodesBOFieldNames.zip_FIPS
-                    loValue = CType(component, ZipCodesBO).zip_FIPS
+                    Return CType(component, ZipCodesBO).zip_FIPS
                 Case ZipCodesBOFieldNames.zip_Type
-                    loValue = CType(component, ZipCodesBO).zip_Type
+                    Return CType(component, ZipCodesBO).zip_Type
                 Case ZipCodesBOFieldNames.zip_country_pk
-                    loValue = CType(component, ZipCodesBO).zip_country_pk
+                    Return CType(component, ZipCodesBO).zip_country_pk
                 Case ZipCodesBOFieldNames.zip_Street
-                    loValue = CType(component, ZipCodesBO).zip_Street
+                    Return CType(component, ZipCodesBO).zip_Street
                 Case Else
                     Throw New StrataFrame.Business.BusinessLayerException("Field not supported.")
             End Select
-            Return loValue
         End Function
 
         Public Overrides Sub SetValue(ByVal component As Object, ByVal value As Object)
