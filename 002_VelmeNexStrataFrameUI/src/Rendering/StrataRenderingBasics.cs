@@ -40,10 +40,10 @@ namespace VelmeNex.StrataFrame.UI.Rendering
             {
                 // The check starts halfway down the box's left side. For a height of 8, the middle
                 // is ceil(8 / 2) = 4.
-                int middle = (int)Math.Ceiling((double)bounds.Height / (double)2);
+                int middle = (int)Math.Ceiling((double)bounds.Height / 2);
                 // The lowest point of the check sits a third of the way across. For a width of 8,
                 // that is ceil(8 / 3) = 3.
-                int middleLeft = (int)Math.Ceiling((double)bounds.Width / (double)3);
+                int middleLeft = (int)Math.Ceiling((double)bounds.Width / 3);
 
                 // The smoothing change is undone by the Restore at the end, so the caller's
                 // setting is kept.
@@ -180,8 +180,8 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                 {
                     // The high nibble is written first, so byte 0x1F becomes "1F". This is the
                     // order HexStringToByteArray reads back.
-                    Result.Append(HexAlphabet[(int)(B >> 4)]);
-                    Result.Append(HexAlphabet[(int)(B & 0xF)]);
+                    Result.Append(HexAlphabet[B >> 4]);
+                    Result.Append(HexAlphabet[B & 0xF]);
                 }
 
                 return Result.ToString();
@@ -192,7 +192,7 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                 // These are weighted luminance factors. For example, pure red (255, 0, 0) gives
                 // (int)76.5 = 76, and alpha is kept.
                 int average = (Int32)((colorIn.R * 0.3) + (colorIn.G * 0.59) + (colorIn.B * 0.11));
-                return Color.FromArgb((int)colorIn.A, average, average, average);
+                return Color.FromArgb(colorIn.A, average, average, average);
             }
 
             public static Color[] ColorsToGrayscale(Color[] colorsIn)
@@ -455,17 +455,15 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                 Color orgColor;
                 Bitmap ditheredImage = new Bitmap(imageToDither.Width, imageToDither.Height);
 
-                // Here y runs over the width and x over the height. Both are passed in that order
-                // to GetPixel and SetPixel, so every pixel is still covered.
-                for (int y = 0; y < imageToDither.Width; y++)
+                for (int x = 0; x < imageToDither.Width; x++)
                 {
-                    for (int x = 0; x < imageToDither.Height; x++)
+                    for (int y = 0; y < imageToDither.Height; y++)
                     {
-                        orgColor = imageToDither.GetPixel(y, x);
+                        orgColor = imageToDither.GetPixel(x, y);
                         if ((x % 2 == 0) && (y % 2 == 0))
                         {
                             // We don't touch the pixel.
-                            ditheredImage.SetPixel(y, x, orgColor);
+                            ditheredImage.SetPixel(x, y, orgColor);
                         }
                         else
                         {
@@ -474,7 +472,7 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                             Color newColor = Color.FromArgb((orgColor.A == 0 ? 0 : (orgColor.A / 2)), orgColor);
 
                             // Update the pixel with Alpha.
-                            ditheredImage.SetPixel(y, x, newColor);
+                            ditheredImage.SetPixel(x, y, newColor);
                         }
                     }
                 }
@@ -606,7 +604,7 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                                                          Color.FromArgb((buttonState == StrataCollapsableButtonState.Down ? 200 : 255), GetColorByBrightness(false, backgroundColorPool))
                                                        };
                 _buttonDownBlend.Positions = new float[3] { 0F, 
-                                                            (buttonState == StrataCollapsableButtonState.Down ? (float)0.4F : (float)0.3F), 
+                                                            (buttonState == StrataCollapsableButtonState.Down ? 0.4F : 0.3F), 
                                                             1F
                                                           };
 
@@ -709,19 +707,19 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                 switch (renderStyle)
                 {
                     case StrataGlassEffectRenderStyle.Top15Percent:
-                        glassArea = (float)objectArea.Height * (float)0.15;
+                        glassArea = objectArea.Height * 0.15F;
                         break;
                     case StrataGlassEffectRenderStyle.Top25Percent:
-                        glassArea = (float)objectArea.Height * (float)0.25;
+                        glassArea = objectArea.Height * 0.25F;
                         break;
                     case StrataGlassEffectRenderStyle.Top35Percent:
-                        glassArea = (float)objectArea.Height * (float)0.35;
+                        glassArea = objectArea.Height * 0.35F;
                         break;
                     case StrataGlassEffectRenderStyle.Top45Percent:
-                        glassArea = (float)objectArea.Height * (float)0.45;
+                        glassArea = objectArea.Height * 0.45F;
                         break;
                     case StrataGlassEffectRenderStyle.Top50Percent:
-                        glassArea = (float)objectArea.Height * (float)0.50;
+                        glassArea = objectArea.Height * 0.50F;
                         break;
                     // TopAbsoluteValue uses absolutePixelValue as given, so it is not limited to
                     // the object's height.
@@ -729,14 +727,14 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                         glassArea = absolutePixelValue;
                         break;
                     default:
-                        glassArea = objectArea.Height * (float)0.50;
+                        glassArea = objectArea.Height * 0.50F;
                         break;
                 }
 
                 // When reversed, the glass band becomes the remaining lower part. For example,
                 // Top25Percent on a height of 40 gives 10, which becomes 30.
                 if (reverseGlassGradient)
-                    glassArea = (float)objectArea.Height - glassArea;
+                    glassArea = objectArea.Height - glassArea;
 
                 if (roundedCorners)
                     _shape = StrataRenderingBasics.CreateRoundedRectangle(new RectangleF(objectArea.Left, objectArea.Top, objectArea.Width, glassArea), cornerCurve, StrataRoundedCornerOptions.TopLeft | StrataRoundedCornerOptions.TopRight);
@@ -796,8 +794,8 @@ namespace VelmeNex.StrataFrame.UI.Rendering
 
                 // The centre is rounded up. For a width of 9, the vertical stroke falls at Left +
                 // 5.
-                int centerX = buttonBounds.Left + (int)Math.Ceiling((double)buttonBounds.Width / (double)2);
-                int centerY = buttonBounds.Top + (int)Math.Ceiling((double)buttonBounds.Height / (double)2);
+                int centerX = buttonBounds.Left + (int)Math.Ceiling((double)buttonBounds.Width / 2);
+                int centerY = buttonBounds.Top + (int)Math.Ceiling((double)buttonBounds.Height / 2);
 
                 Color[] lineColors = new Color[2] { lineColor, lineColorDark };
                 // Buttons narrower than 8 pixels get a 1-pixel symbol on a 2-pixel halo, and wider
@@ -905,7 +903,7 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                 // example, a height of 21 with a maximum of 6 gives a top offset of round((21 - 1
                 // - 6) / 2) = 7.
                 if (_outerBox.Height > progressBarMaxHeight)
-                    _outerBox = new Rectangle(bounds.Left, bounds.Top + (int)Math.Round((double)(bounds.Height - 1 - progressBarMaxHeight) / (double)2), bounds.Width - 1, progressBarMaxHeight);
+                    _outerBox = new Rectangle(bounds.Left, bounds.Top + (int)Math.Round((double)(bounds.Height - 1 - progressBarMaxHeight) / 2), bounds.Width - 1, progressBarMaxHeight);
 
                 _shape = CreateRoundedRectangle(_outerBox, borderCurve);
 
@@ -919,7 +917,7 @@ namespace VelmeNex.StrataFrame.UI.Rendering
 
                 // The value is clamped to maximum above but has no lower bound. A maximum of 0
                 // makes this division produce NaN or infinity rather than throw.
-                double _percent = (double)value / (double)maximum;
+                double _percent = (double)value / maximum;
 
                 // calculate the width of the colored (filled) area
                 _progressValue = _outerBox.Width * _percent;
@@ -1056,7 +1054,7 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                                                                    Color.LightGray,
                                                                    Color.White };
 
-                        _buttonCenterBlend.Positions = new float[3] { (float)0.0, (float)0.4, (float)1.0 };
+                        _buttonCenterBlend.Positions = new float[3] { 0.0F, 0.4F, 1.0F };
                     }
                     else
                     {
@@ -1067,9 +1065,9 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                                                                        Color.White
                                                                      };
 
-                            _buttonCenterBlend.Positions = new float[3] { (float)0.0,
-                                                                      (float)0.4,
-                                                                      (float)1.0
+                            _buttonCenterBlend.Positions = new float[3] { 0.0F,
+                                                                      0.4F,
+                                                                      1.0F
                                                                     };
                         }
                         else
@@ -1079,9 +1077,9 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                                                                        Color.White
                                                                      };
 
-                            _buttonCenterBlend.Positions = new float[3] { (float)0.0,
-                                                                          (float)0.4,
-                                                                          (float)1.0
+                            _buttonCenterBlend.Positions = new float[3] { 0.0F,
+                                                                          0.4F,
+                                                                          1.0F
                                                                         };
                         }
                     }
@@ -1091,7 +1089,7 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                     _buttonCenter.InterpolationColors = _buttonCenterBlend;
                     // The gradient centre moves 15% of the way toward the dot's top-left corner.
                     // This gives an up-left highlight wherever the glyph is drawn.
-                    _buttonCenter.CenterPoint = new PointF((_buttonCenter.CenterPoint.X - ((_buttonCenter.CenterPoint.X - _innerBox.Left) * (float)0.15)), (_buttonCenter.CenterPoint.Y - ((_buttonCenter.CenterPoint.Y - _innerBox.Top) * (float)0.15)));
+                    _buttonCenter.CenterPoint = new PointF((_buttonCenter.CenterPoint.X - ((_buttonCenter.CenterPoint.X - _innerBox.Left) * 0.15F)), (_buttonCenter.CenterPoint.Y - ((_buttonCenter.CenterPoint.Y - _innerBox.Top) * 0.15F)));
 
                     dc.FillPath(_buttonCenter, _p);
                     dc.DrawPath(_innerPen, _p);
@@ -1277,8 +1275,8 @@ namespace VelmeNex.StrataFrame.UI.Rendering
 
             public static Bitmap ImageToGrayscale(Bitmap imageToConvert, bool ditherImage)
             {
-                Color AN;
-                Color A;
+                Color grayColor;
+                Color orgColor;
 
                 Bitmap newImage = new Bitmap(imageToConvert.Width, imageToConvert.Height);
 
@@ -1286,12 +1284,12 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                 {
                     for (int y = 0; y < imageToConvert.Height; y++)
                     {
-                        A = imageToConvert.GetPixel(x, y);
-                        int average = (Int32)((A.R * 0.3) + (A.G * 0.59) + (A.B * 0.11));
-                        AN = Color.FromArgb((int)A.A, average, average, average);
+                        orgColor = imageToConvert.GetPixel(x, y);
+                        int average = (Int32)((orgColor.R * 0.3) + (orgColor.G * 0.59) + (orgColor.B * 0.11));
+                        grayColor = Color.FromArgb(orgColor.A, average, average, average);
                         if (!ditherImage)
                         {
-                            newImage.SetPixel(x, y, AN);
+                            newImage.SetPixel(x, y, grayColor);
                         }
                         else
                         {
@@ -1301,11 +1299,11 @@ namespace VelmeNex.StrataFrame.UI.Rendering
                             if ((y % 2 == 0) && (x % 2 == 0))
                             {
                                 // We don't touch the pixel.
-                                newImage.SetPixel(x, y, AN);
+                                newImage.SetPixel(x, y, grayColor);
                             }
                             else
                             {
-                                Color newColor = Color.FromArgb((A.A == 0 ? 0 : (A.A / 2)), AN);
+                                Color newColor = Color.FromArgb((orgColor.A == 0 ? 0 : (orgColor.A / 2)), grayColor);
 
                                 // Update the pixel with Alpha.
                                 newImage.SetPixel(x, y, newColor);
@@ -1321,7 +1319,7 @@ namespace VelmeNex.StrataFrame.UI.Rendering
             {
                 // Each colour channel is subtracted from 255, and alpha is kept. For example, (10,
                 // 20, 30) becomes (245, 235, 225).
-                return Color.FromArgb((int)colorIn.A,
+                return Color.FromArgb(colorIn.A,
                                       (Color.White.R - colorIn.R),
                                       (Color.White.G - colorIn.G),
                                       (Color.White.B - colorIn.B));
