@@ -22,13 +22,13 @@ namespace VelmeNex.StrataFrame.UI.Collections
         #region Internal Methods
         internal void ResetAllButtonStates()
         {
-            foreach (var item in this)
-                ((StrataListViewGroup)item).ButtonState = StrataCollapsableButtonState.Normal;
+            foreach (StrataListViewGroup item in this)
+                item.ButtonState = StrataCollapsableButtonState.Normal;
         }
         internal void ResetRenderedFlags()
         {
-            foreach (var item in this)
-                ((StrataListViewGroup)item).IsRendered = false;
+            foreach (StrataListViewGroup item in this)
+                item.IsRendered = false;
         }
         #endregion
         #region Protected Methods
@@ -173,8 +173,7 @@ namespace VelmeNex.StrataFrame.UI.Collections
         {
             get
             {
-                StrataListViewGroup item = null;
-                item = this[text];
+                StrataListViewGroup item = this[text];
                 // Non-short-circuit AND; both operands are plain bools, so the result is the same
                 // as &&.
                 if (item == null & createIfNotInCollection)

@@ -122,18 +122,18 @@ namespace VelmeNex.StrataFrame.UI.Collections
         internal void ClearAllRadioStatesExcept(StrataListViewItem item,
                                                 int columnIndex)
         {
-            // The loop variable is a top-level item despite its name; only the given column of the
-            // other items is reset, so radio groups are per column and span the whole list.
-            foreach (StrataListViewItem subItem in this)
+            // Only the given column of the other items is reset, so radio groups are per column and
+            // span the whole list.
+            foreach (StrataListViewItem otherItem in this)
             {
-                if (subItem != item)
+                if (otherItem != item)
                 {
                     // Column 0 is the item itself and column n maps to SubItems[n - 1]; an item
                     // with fewer subitems than columnIndex has no radio there.
                     if (columnIndex == 0)
-                        subItem.ResetRadioButtonStatus();
-                    else if (columnIndex <= subItem.SubItems.Count)
-                        subItem.SubItems[columnIndex - 1].ResetRadioButtonStatus();
+                        otherItem.ResetRadioButtonStatus();
+                    else if (columnIndex <= otherItem.SubItems.Count)
+                        otherItem.SubItems[columnIndex - 1].ResetRadioButtonStatus();
                 }
             }
         }

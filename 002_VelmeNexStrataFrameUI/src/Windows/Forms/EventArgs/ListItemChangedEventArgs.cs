@@ -17,9 +17,9 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms.EventArgs
             _IsDimensionChanging = false;
             _Item = item;
         }
-        public ListItemChangedEventArgs(StrataListViewItem item, bool isDimenionChanging)
+        public ListItemChangedEventArgs(StrataListViewItem item, bool isDimensionChanging)
         {
-            _IsDimensionChanging = isDimenionChanging;
+            _IsDimensionChanging = isDimensionChanging;
             _Item = item;
         }
 
