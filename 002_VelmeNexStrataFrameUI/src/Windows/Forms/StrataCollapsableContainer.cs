@@ -267,23 +267,23 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
         {
             get 
             {
-                var ah          = _HeaderHeight - (_ShowActionArea ? _ActionAreaHeight : 0);
+                var height      = _HeaderHeight - (_ShowActionArea ? _ActionAreaHeight : 0);
                 // The image takes its width plus two buffers plus the X offset; a negative offset
                 // narrows the gap.
                 var leftOffset  = _HeaderImage == null ? 0 : _HeaderImage.Width + BUFFER + BUFFER + _HeaderImageOffset.X;
 
                 // The minimum of 10 keeps the height positive when the action area is about as
                 // tall as the header.
-                if (ah < 10)
+                if (height < 10)
                 {
-                    ah = 10;
+                    height = 10;
                 }
 
                 return new Rectangle(
-                    2 + leftOffset,
-                    2,
+                    BUFFER + leftOffset,
+                    BUFFER,
                     Width - BUFFER - BUFFER - leftOffset,
-                    ah - BUFFER - BUFFER);
+                    height - BUFFER - BUFFER);
             }
         }
 
@@ -296,18 +296,18 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
         {
             get
             {
-                var eh = HeaderArea.Height - (_ShowActionArea ? _ActionAreaHeight : 0);
+                var height = HeaderArea.Height - (_ShowActionArea ? _ActionAreaHeight : 0);
 
-                if (eh < 10)
+                if (height < 10)
                 {
-                    eh = 10;
+                    height = 10;
                 }
 
                 return new Rectangle(
                     0,
                     0, 
                     Width,
-                    eh);
+                    height);
             }
         }
 
@@ -322,11 +322,11 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
             // Height unconditionally.
             get
             {
-                var na          = new Rectangle(0, 0, 0, 0);
+                var area        = new Rectangle(0, 0, 0, 0);
                 // A Graphics is created on every access; each of AdjustPadding,
                 // RenderNotificationArea and the collapse code reads this property, so each
                 // creates one.
-                var gp          = CreateGraphics();
+                var graphics    = CreateGraphics();
                 SizeF size;
                 var format      = new StringFormat();
                 var width       = Width;
@@ -347,24 +347,24 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
 
                     width -= (BUFFER + BUFFER);
 
-                    size = gp.MeasureString(_NotificationText, _NotificationFont, width, format);
+                    size = graphics.MeasureString(_NotificationText, _NotificationFont, width, format);
 
                     height = (int)Math.Ceiling(size.Height) + (BUFFER + BUFFER + BUFFER + BUFFER);
 
                     if (height < 20)
                         height = 20;
 
-                    na = new Rectangle(
+                    area = new Rectangle(
                         0,
                         ClientRectangle.Bottom - height,
                         Width,
                         height);
                 }
 
-                gp.Dispose();
+                graphics.Dispose();
                 format.Dispose();
 
-                return na;
+                return area;
             }
         }
 
@@ -1253,18 +1253,18 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
 
             // A new bitmap is made each paint; it is passed on for drawing and disposed after.
             itemImage = new Bitmap(StrataRenderingBasics.CheckBoxSize.Width, StrataRenderingBasics.CheckBoxSize.Height);
-            var gp = Graphics.FromImage(itemImage);
+            var graphics = Graphics.FromImage(itemImage);
 
             if (item.Checked)
             {
-                StrataRenderingBasics.DrawCheckBox(gp, new Point(0, 0), StrataCheckBoxSupportType.TwoState, StrataCheckedState.Checked);
+                StrataRenderingBasics.DrawCheckBox(graphics, new Point(0, 0), StrataCheckBoxSupportType.TwoState, StrataCheckedState.Checked);
             }
             else
             {
-                StrataRenderingBasics.DrawCheckBox(gp, new Point(0, 0), StrataCheckBoxSupportType.TwoState, StrataCheckedState.Unchecked);
+                StrataRenderingBasics.DrawCheckBox(graphics, new Point(0, 0), StrataCheckBoxSupportType.TwoState, StrataCheckedState.Unchecked);
             }
 
-            gp.Dispose();
+            graphics.Dispose();
 
             if (itemImage != null)
                 itemWidth  += StrataRenderingBasics.CheckBoxSize.Width + 2;
@@ -1395,11 +1395,11 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
             {
                 // Integer division happens before the Ceiling; an image taller than the strip gets
                 // a negative top and is clipped.
-                var h = (int)Math.Ceiling((double)((HeaderTextAreaUnbuffered.Height - _HeaderImage.Height) / 2));
+                var imageTop = (int)Math.Ceiling((double)((HeaderTextAreaUnbuffered.Height - _HeaderImage.Height) / 2));
 
                 dc.DrawImage(_HeaderImage, 
                     2 + _HeaderImageOffset.X,
-                    h + _HeaderImageOffset.Y, 
+                    imageTop + _HeaderImageOffset.Y, 
                     _HeaderImage.Width,
                     _HeaderImage.Height);
             }
@@ -1448,8 +1448,8 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
         /// <param name="dc">The device context on which the rendering is to occur.</param>
         private void RenderNotificationArea(Graphics dc)
         {
-            var na          = NotificationArea;
-            Rectangle tr;
+            var area        = NotificationArea;
+            Rectangle textArea;
             var format      = new StringFormat();
             var textBrush   = new SolidBrush(_NotificationTextColor);
             var bgBrush     = new SolidBrush(_NotificationBackColor);
@@ -1459,22 +1459,22 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
             format.LineAlignment= StringAlignment.Center;
             format.Trimming     = StringTrimming.EllipsisWord;
 
-            tr  = new Rectangle(
+            textArea = new Rectangle(
                 BUFFER + (_NotificationImage == null ? 0 : _NotificationImage.Width + BUFFER),
-                BUFFER + na.Top,
-                na.Width - (_NotificationImage == null ? 0 : _NotificationImage.Width + BUFFER),
-                na.Height - BUFFER);
+                BUFFER + area.Top,
+                area.Width - (_NotificationImage == null ? 0 : _NotificationImage.Width + BUFFER),
+                area.Height - BUFFER);
 
-            dc.FillRectangle(bgBrush, na);
+            dc.FillRectangle(bgBrush, area);
             
             // The line above the footer is drawn only while open; when collapsed, the header line
             // already separates it.
             if (_IsBodyShown)
             {
-                dc.DrawLine(borderPen, na.Left, na.Top, na.Right, na.Top);
+                dc.DrawLine(borderPen, area.Left, area.Top, area.Right, area.Top);
             }
 
-            dc.DrawString(_NotificationText, _NotificationFont, textBrush, tr, format);
+            dc.DrawString(_NotificationText, _NotificationFont, textBrush, textArea, format);
 
             if (_NotificationImage != null)
             {
@@ -1484,19 +1484,19 @@ namespace VelmeNex.StrataFrame.UI.Windows.Forms
                 {
                     case StrataVerticalAlignment.Center:
                         {
-                            top = na.Top + (int)Math.Ceiling((double)(na.Height - _NotificationImage.Height) / 2);
+                            top = area.Top + (int)Math.Ceiling((double)(area.Height - _NotificationImage.Height) / 2);
                             break;
                         }
                     case StrataVerticalAlignment.Bottom:
                         {
-                            top = na.Bottom - _NotificationImage.Height - BUFFER;
+                            top = area.Bottom - _NotificationImage.Height - BUFFER;
                             break;
                         }
                     // Top alignment is measured from the text rectangle, so the image sits 4
                     // pixels below the footer's top edge.
                     default: // Top
                         {
-                            top = tr.Top + BUFFER;
+                            top = textArea.Top + BUFFER;
                             break;
                         }
                 }
