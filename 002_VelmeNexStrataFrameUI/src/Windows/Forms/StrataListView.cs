@@ -1613,8 +1613,8 @@ public class StrataListView : StrataUserControlBase
         var text = new SolidBrush(group.TextColor);
         SizeF textSize;
         // The line is drawn at the vertical midpoint of the text area, rounded up.
-        var lineLeft = textArea.Top + (int)Math.Ceiling((double)textArea.Height / 2);
-        var lineRight = textArea.Left + (textArea.Width / 2);
+        var lineTop = textArea.Top + (int)Math.Ceiling((double)textArea.Height / 2);
+        var textCenter = textArea.Left + (textArea.Width / 2);
 
         format.Alignment = group.Alignment;
         format.LineAlignment = StringAlignment.Center;
@@ -1636,22 +1636,22 @@ public class StrataListView : StrataUserControlBase
                 switch (group.Alignment)
                 {
                     case StringAlignment.Near:
-                        dc.DrawLine(border, textArea.Left + textSize.Width + 2, lineLeft, renderBounds.Right - 4, lineLeft); // Line Beside
+                        dc.DrawLine(border, textArea.Left + textSize.Width + 2, lineTop, renderBounds.Right - 4, lineTop); // Line Beside
                         break;
 
                     case StringAlignment.Center:
                         // Centred text gets two segments, one on each side, each kept 4 px away
                         // from the text.
-                        dc.DrawLine(border, textArea.Left + 2, lineLeft, lineRight - (textSize.Width / 2) - 4, lineLeft); // Line Left
-                        dc.DrawLine(border, lineRight + (textSize.Width / 2) + 4, lineLeft, textArea.Right - 4, lineLeft); // Line Right
+                        dc.DrawLine(border, textArea.Left + 2, lineTop, textCenter - (textSize.Width / 2) - 4, lineTop); // Line Left
+                        dc.DrawLine(border, textCenter + (textSize.Width / 2) + 4, lineTop, textArea.Right - 4, lineTop); // Line Right
                         break;
 
                     case StringAlignment.Far:
-                        dc.DrawLine(border, textArea.Left + 2, lineLeft, textArea.Right - textSize.Width - 4, lineLeft);  // Line Beside
+                        dc.DrawLine(border, textArea.Left + 2, lineTop, textArea.Right - textSize.Width - 4, lineTop);  // Line Beside
                         break;
 
                     default:
-                        dc.DrawLine(border, textArea.Left + textSize.Width + 2, lineLeft, renderBounds.Right - 4, lineLeft); // Line Beside
+                        dc.DrawLine(border, textArea.Left + textSize.Width + 2, lineTop, renderBounds.Right - 4, lineTop); // Line Beside
                         break;
                 }
 
@@ -1668,11 +1668,11 @@ public class StrataListView : StrataUserControlBase
                     case StringAlignment.Near:
                         if (_GroupCollapseButtonLocation == StrataListGroupCollapseButtonLocation.Right)
                         {
-                            dc.DrawLine(border, textArea.Left + textSize.Width + 2, lineLeft, group.ButtonBounds.Left - 4, lineLeft);  // Line Beside
+                            dc.DrawLine(border, textArea.Left + textSize.Width + 2, lineTop, group.ButtonBounds.Left - 4, lineTop);  // Line Beside
                         }
                         else
                         {
-                            dc.DrawLine(border, textArea.Left + textSize.Width + 2, lineLeft, renderBounds.Right - 4, lineLeft);  // Line Beside
+                            dc.DrawLine(border, textArea.Left + textSize.Width + 2, lineTop, renderBounds.Right - 4, lineTop);  // Line Beside
                         }
 
                         break;
@@ -1680,13 +1680,13 @@ public class StrataListView : StrataUserControlBase
                     case StringAlignment.Center:
                         if (_GroupCollapseButtonLocation == StrataListGroupCollapseButtonLocation.Right)
                         {
-                            dc.DrawLine(border, textArea.Left + 2, lineLeft, lineRight - (textSize.Width / 2) - 4, lineLeft); // Line Left
-                            dc.DrawLine(border, lineRight + (textSize.Width / 2) + 4, lineLeft, group.ButtonBounds.Left - 4, lineLeft); // Line Right
+                            dc.DrawLine(border, textArea.Left + 2, lineTop, textCenter - (textSize.Width / 2) - 4, lineTop); // Line Left
+                            dc.DrawLine(border, textCenter + (textSize.Width / 2) + 4, lineTop, group.ButtonBounds.Left - 4, lineTop); // Line Right
                         }
                         else
                         {
-                            dc.DrawLine(border, group.ButtonBounds.Right + 2, lineLeft, lineRight - (textSize.Width / 2) - 4, lineLeft); // Line Left
-                            dc.DrawLine(border, lineRight + (textSize.Width / 2) + 4, lineLeft, textArea.Right - 4, lineLeft); // Line Right
+                            dc.DrawLine(border, group.ButtonBounds.Right + 2, lineTop, textCenter - (textSize.Width / 2) - 4, lineTop); // Line Left
+                            dc.DrawLine(border, textCenter + (textSize.Width / 2) + 4, lineTop, textArea.Right - 4, lineTop); // Line Right
                         }
 
                         break;
@@ -1694,11 +1694,11 @@ public class StrataListView : StrataUserControlBase
                     case StringAlignment.Far:
                         if (_GroupCollapseButtonLocation == StrataListGroupCollapseButtonLocation.Right)
                         {
-                            dc.DrawLine(border, textArea.Left + 2, lineLeft, textArea.Right - textSize.Width - 4, lineLeft);  // Line Beside
+                            dc.DrawLine(border, textArea.Left + 2, lineTop, textArea.Right - textSize.Width - 4, lineTop);  // Line Beside
                         }
                         else
                         {
-                            dc.DrawLine(border, group.ButtonBounds.Right + 2, lineLeft, textArea.Right - textSize.Width - 4, lineLeft);  // Line Beside
+                            dc.DrawLine(border, group.ButtonBounds.Right + 2, lineTop, textArea.Right - textSize.Width - 4, lineTop);  // Line Beside
                         }
 
                         break;
@@ -1706,11 +1706,11 @@ public class StrataListView : StrataUserControlBase
                     default:
                         if (_GroupCollapseButtonLocation == StrataListGroupCollapseButtonLocation.Right)
                         {
-                            dc.DrawLine(border, textArea.Left + textSize.Width + 2, lineLeft, group.ButtonBounds.Left - 4, lineLeft);  // Line Beside
+                            dc.DrawLine(border, textArea.Left + textSize.Width + 2, lineTop, group.ButtonBounds.Left - 4, lineTop);  // Line Beside
                         }
                         else
                         {
-                            dc.DrawLine(border, textArea.Left + textSize.Width + 2, lineLeft, renderBounds.Right - 4, lineLeft);  // Line Beside
+                            dc.DrawLine(border, textArea.Left + textSize.Width + 2, lineTop, renderBounds.Right - 4, lineTop);  // Line Beside
                         }
 
                         break;
@@ -1747,7 +1747,7 @@ public class StrataListView : StrataUserControlBase
         // The highlight area is inset 2 px left, 1 px top and bottom, with a 5 px corner radius.
         var renderingPath = StrataRenderingBasics.CreateRoundedRectangle(highlightArea, 5);
         var border = new Pen(_ap.BorderColor, 1);
-        var form = new Pen(Color.FromArgb(128, Color.White));
+        var highlight = new Pen(Color.FromArgb(128, Color.White));
         var text = new SolidBrush(group.TextColor);
         var brushHover = new LinearGradientBrush(
             rect: renderBounds,
@@ -1782,13 +1782,13 @@ public class StrataListView : StrataUserControlBase
         dc.DrawString(group.Text, _GroupFont, text, textArea, format);
         dc.DrawPath(border, renderingPath);
         // A semi-transparent white line and arc along the top inner edge give the bar a highlight.
-        dc.DrawLine(form, highlightArea.Left + 5, highlightArea.Top + 1, highlightArea.Right - 5, highlightArea.Top + 1);
-        dc.DrawArc(form, new RectangleF(highlightArea.Right - 6, highlightArea.Top + 1, 5, 5), 270, 90);
+        dc.DrawLine(highlight, highlightArea.Left + 5, highlightArea.Top + 1, highlightArea.Right - 5, highlightArea.Top + 1);
+        dc.DrawArc(highlight, new RectangleF(highlightArea.Right - 6, highlightArea.Top + 1, 5, 5), 270, 90);
 
         brushHover.Dispose();
         format.Dispose();
         text.Dispose();
-        form.Dispose();
+        highlight.Dispose();
         border.Dispose();
         renderingPath.Dispose();
         background.Dispose();
@@ -1912,7 +1912,7 @@ public class StrataListView : StrataUserControlBase
         // --------------------------------
         // Item Level Override
 
-        var itemForce = item.BackgroundColor == Color.Empty ? null : new SolidBrush(item.BackgroundColor);
+        var itemBackground = item.BackgroundColor == Color.Empty ? null : new SolidBrush(item.BackgroundColor);
 
         // --------------------------------
 
@@ -1957,9 +1957,9 @@ public class StrataListView : StrataUserControlBase
         {
             dc.FillRectangle(background, renderArea);
         }
-        else if (itemForce != null)
+        else if (itemBackground != null)
         {
-            dc.FillRectangle(itemForce, renderArea);
+            dc.FillRectangle(itemBackground, renderArea);
         }
 
         // ----------------------------------------------
@@ -2101,9 +2101,9 @@ public class StrataListView : StrataUserControlBase
             dc.DrawString(item.Text, string.IsNullOrEmpty(item.TextCustomFontKey) ? _TextFont : _CustomFonts.HasKey(item.TextCustomFontKey) ? _CustomFonts[item.TextCustomFontKey].TextFont : _TextFont, text, textArea, format);
         }
 
-        if (itemForce != null)
+        if (itemBackground != null)
         {
-            itemForce.Dispose();
+            itemBackground.Dispose();
         }
 
         if (image != null)
@@ -2517,7 +2517,7 @@ public class StrataListView : StrataUserControlBase
         var noRender = true;
         Rectangle invalidationArea;
         var left = RenderArea.X;
-        var area = RenderArea.Top;
+        var renderTop = RenderArea.Top;
         var width = RenderArea.Width;
         var height = RenderArea.Height;
         var lineTop = RenderArea.Top;
@@ -2525,7 +2525,7 @@ public class StrataListView : StrataUserControlBase
         gs = dc.Save();
         // The test area extends two rows below the view, so a row that is partly visible at the
         // bottom is still drawn.
-        invalidationArea = new Rectangle(left, area, width, height + _ItemHeight * 2);
+        invalidationArea = new Rectangle(left, renderTop, width, height + _ItemHeight * 2);
 
         dc.SetClip(RenderArea);
         // Bounds are refreshed, and old embedded hit areas cleared, so only cells drawn in this
@@ -3762,10 +3762,7 @@ public class StrataListView : StrataUserControlBase
     {
         get
         {
-            var width = Width;
-            var height = _ColumnHeight;
-
-            return new Rectangle(0, 0, width, height);
+            return new Rectangle(0, 0, Width, _ColumnHeight);
         }
     }
 
