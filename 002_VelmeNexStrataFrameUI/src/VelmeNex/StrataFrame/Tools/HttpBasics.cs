@@ -33,7 +33,6 @@ namespace VelmeNex.StrataFrame.Tools
         {
             StringBuilder xml = new StringBuilder(1024);
             StringWriter writer = new StringWriter(xml);
-            string data = string.Empty;
 
             // Make sure the data table as a name.
             if (string.IsNullOrEmpty(content.TableName))
@@ -43,8 +42,7 @@ namespace VelmeNex.StrataFrame.Tools
             // Base64ToDataTable.
             content.WriteXml(writer, XmlWriteMode.WriteSchema);
 
-            data = xml.ToString();
-            return System.Convert.ToBase64String(Encoding.UTF8.GetBytes(data));
+            return System.Convert.ToBase64String(Encoding.UTF8.GetBytes(xml.ToString()));
         }
 
         public static bool IsConnectedToInternet()
